@@ -420,8 +420,8 @@ Partial Public Class RiskViewPresenter
             If _riskAssociatedWithCert Is Nothing OrElse _riskAssociatedWithCert.Count = 0 Then
                 GetRiskCausedCert()
             End If
-            ' Headers are matched by Guid, not by reference.
-            If _riskAssociatedWithCert IsNot Nothing AndAlso _riskAssociatedWithCert.FirstOrDefault(Function(risk) risk.Guid = currentRiskHeader.Guid) IsNot Nothing Then
+            ' Headers are matched by ID, not by reference.
+            If _riskAssociatedWithCert IsNot Nothing AndAlso _riskAssociatedWithCert.FirstOrDefault(Function(risk) risk.ID = currentRiskHeader.ID) IsNot Nothing Then
                 isAssignedDuringCert = True
             End If
 

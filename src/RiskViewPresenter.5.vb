@@ -153,7 +153,7 @@ Partial Public Class RiskViewPresenter
             afterpregnancyBMI = participant.PregnancyBMIAfterpregnancy(latestpregnancy)
             'macro: =F855
             afterpregnancyBMINo310 = participant.PregnancyBMIAfterpregnancy(latestpregnancy)
-            Dim pregnancyWeightGained = latestpregnancy.WeightGained
+            Dim pregnancyWeightGained = latestpregnancy.WeightGain
         End If
         If Not latestAnthro Is Nothing Then
             ' macro: =F842
@@ -567,7 +567,7 @@ Partial Public Class RiskViewPresenter
 
     Public Sub RemoveRiskCode(ByVal riskCd As String)
         If Not View.CurrentRiskHeader Is Nothing AndAlso View.CurrentRiskHeader.cRiskDetList.Count > 0 Then
-            Dim riskdetlist = From riskDet In View.CurrentRiskHeader.cRiskDetList Where riskDet.RiskCd = riskCd
+            Dim riskdetlist = From riskDet In View.CurrentRiskHeader.cRiskDetList Where riskDet.ParticipantRiskCd = riskCd
             Dim riskDetail As cRiskDet = (From riskdet In riskdetlist Select riskdet).FirstOrDefault()
             If riskDetail IsNot Nothing Then
                 ' Only the first matching detail is removed, and only while more than one

@@ -317,7 +317,7 @@ Partial Public Class RiskViewPresenter
         ' the children birthdate is equal to the Mom's most recent pregnancy date
         ' Priority based upon the Child's priority
         If currentParticipant.IsBreastfeeding Then
-            Dim mostRecentPregnancy As cRiskDet = currentParticipant.MostRecentPregnancy
+            Dim mostRecentPregnancy As cPregnancy = currentParticipant.MostRecentPregnancy
 
             ' have to gather the parent at risk code for child child...
             Dim isPartList As New ClientList(Of cParticipant)
@@ -466,7 +466,7 @@ Partial Public Class RiskViewPresenter
 
         ' - Pregnant Participant's assigned HIGHER LEVEL Risk Code (601 + [alphabet])
         If currentParticipant.IsPregnant AndAlso InterviewRiskExists("338") Then
-            Dim mostRecentPregnancy As cRiskDet = currentParticipant.MostRecentPregnancy
+            Dim mostRecentPregnancy As cPregnancy = currentParticipant.MostRecentPregnancy
 
             ' have to gather the parent at risk code for child child...
             Dim isiPmtList As New ClientList(Of cParticipant)
