@@ -1,5 +1,6 @@
 Imports System.ComponentModel
 Imports Microsoft.Practices.CompositeUI
+Imports SignIn
 Imports TALMEBEX.ClinicServicesDataModule
 Imports TALMEBEX.ClinicServicesDataModule.Interface.Services
 Imports TALMEBEX.LoginController.Interface.Services

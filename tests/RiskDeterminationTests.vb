@@ -42,7 +42,6 @@ Public Class RiskDeterminationTests
         Assert.True(svc.IsAtRisk121B(False, True, 5F, 24, False))
         Assert.False(svc.IsAtRisk121A(False, True, 5F, 24, False))
         Assert.True(svc.IsAtRisk121A(False, True, 10F, 30, False))
-        ' 113 / 114 / 115
         Assert.True(svc.IsAtRisk113(True, 24, 10F, 95F, 20F, False))
         Assert.True(svc.IsAtRisk113(True, 30, 95F, Nothing, Nothing, False))
         Assert.False(svc.IsAtRisk113(True, 23, 99F, 99F, 20F, False))
@@ -81,6 +80,7 @@ Public Class RiskDeterminationTests
         Assert.False(svc.IsAtRisk133(Request133(False, 18D, 40, False)) OrElse svc.IsAtRisk133(Request133(False, 18D, 99, True)))
         Assert.True(svc.IsAtRisk133(Request133(True, 22D, 36, False)))
         Assert.True(svc.IsAtRisk133(Request133(True, 22D, 55, True)))
+        Assert.False(svc.IsAtRisk133(Request133(True, 22D, 54, True)))
         Assert.True(svc.IsAtRisk133(Request133(True, 30D, 21, False)))
         Dim unset = Request133(False, 30D, 60, False)
         unset.NonBreastfeedingPrePregnancyObeseSysParm = 0D

@@ -1,4 +1,5 @@
 Imports System.ComponentModel
+Imports System.Runtime.CompilerServices
 Imports Microsoft.Practices.CompositeUI
 Imports Microsoft.Practices.CompositeUI.EventBroker
 Imports Microsoft.Practices.EnterpriseLibrary.Validation
@@ -108,10 +109,10 @@ Namespace CSViewModule
         End Function
 
         ''' <summary>
-        ''' The signed-in staff member's rights in the unit. The sign-in grants rights per unit,
-        ''' so a record's creation time (asOf) does not narrow them.
+        ''' The signed-in staff member's rights in the unit (GetAccess). The sign-in grants rights
+        ''' per unit, so a record's creation time does not narrow them.
         ''' </summary>
-        Public Function GetAccess(unitName As String, Optional asOf As DateTimeOffset? = Nothing) As IUnitAccess
+        Friend Function ReadAccess(unitName As String) As IUnitAccess
             _access = WorkItem.Services.Get(Of ILoginService)().GetUnitAccess(unitName)
             Return _access
         End Function
@@ -146,5 +147,22 @@ Namespace CSViewModule
             End If
         End Sub
     End Class
+
+End Namespace
+
+Namespace Infrastructure.Interface
+
+    Public Module PresenterAccess
+        ''' <summary>
+        ''' The signed-in staff member's rights in the unit, read through the panel's presenter. A
+        ''' panel whose presenter is not handed in yet has no rights yet (Nothing): Mono raises
+        ''' binding events while the designer code runs, before the builder sets the presenter.
+        ''' </summary>
+        <Extension>
+        Public Function GetAccess(Of TView)(presenter As CSViewModule.ClinicServicePresenter(Of TView), unitName As String, Optional asOf As DateTimeOffset? = Nothing) As IUnitAccess
+            If presenter Is Nothing Then Return Nothing
+            Return presenter.ReadAccess(unitName)
+        End Function
+    End Module
 
 End Namespace
