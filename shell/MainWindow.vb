@@ -45,6 +45,11 @@ Public Class MainWindow
         Controls.Add(View)
         Controls.Add(messages)
         Controls.Add(tools)
+    End Sub
+
+    ''' <summary>The panel is shown once the window is: it loads before it is shown, as a form does.</summary>
+    Protected Overrides Sub OnLoad(e As EventArgs)
+        MyBase.OnLoad(e)
         View.Show()
     End Sub
 

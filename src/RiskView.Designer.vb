@@ -485,8 +485,8 @@ Partial Class RiskView
         '
         'BindingSourceRiskDet
         '
-        Me.BindingSourceRiskDet.DataMember = "cRiskDetList"
         Me.BindingSourceRiskDet.DataSource = Me.BindingSourceRiskHeader
+        Me.BindingSourceRiskDet.DataMember = "cRiskDetList"
         '
         'BindingSourceInterviews
         '

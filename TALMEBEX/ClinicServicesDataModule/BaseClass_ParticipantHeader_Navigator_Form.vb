@@ -229,21 +229,9 @@ Namespace ClinicServicesDataModule
             End If
             Dim position As Integer = If(keep Is Nothing, -1, _participants.FindIndex(Function(p) p.ID = keep.ID))
 
-            ' The bindings of both lists are held while the list changes: Mono's CurrencyManager
-            ' would push the old positions, which the new lists may not have, to bound controls.
-            Dim records As BindingSource = NavigatorControl.BindingSource
-            bsParticipant.SuspendBinding()
-            If records IsNot Nothing Then records.SuspendBinding()
-            Try
-                bsParticipant.ResetBindings(False)
-                If position > 0 Then bsParticipant.Position = position
-            Finally
-                bsParticipant.ResumeBinding()
-                If records IsNot Nothing Then
-                    records.ResumeBinding()
-                    records.ResetBindings(False)
-                End If
-            End Try
+            bngPrimary.KeepRecordPositionValid()
+            bsParticipant.ResetBindings(False)
+            If position > 0 Then bsParticipant.Position = position
             If ClinicServicesDataModule IsNot Nothing Then ClinicServicesDataModule.CurrentParticipant = CurrentParticipant
             UpdateParticipantHeader()
         End Sub

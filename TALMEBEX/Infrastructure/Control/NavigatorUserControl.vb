@@ -56,13 +56,14 @@ Namespace Infrastructure.Control
         End Sub
 
         ''' <summary>
-        ''' When a list with records replaces an empty one, Mono's CurrencyManager keeps the empty
-        ''' list's position -1 and its listeners (a BindingSource chained on this one) read Current
-        ''' there, which throws. The first record is made current before they are told.
+        ''' When another list replaces the source's list, Mono's CurrencyManager keeps the old
+        ''' list's position (-1 for an empty one) and its listeners (a BindingSource chained on
+        ''' this one) read Current there, which throws when the new list has no such record. The
+        ''' first record is made current before they are told.
         ''' </summary>
         Public Shared Sub KeepPositionOnRecords(source As BindingSource)
             Dim manager As CurrencyManager = source.CurrencyManager
-            AddHandler manager.MetaDataChanged, Sub() If manager.Position < 0 AndAlso manager.Count > 0 Then manager.Position = 0
+            AddHandler manager.MetaDataChanged, Sub() If manager.Count > 0 AndAlso (manager.Position < 0 OrElse manager.Position >= manager.Count) Then manager.Position = 0
         End Sub
 
 #Region "Properties"

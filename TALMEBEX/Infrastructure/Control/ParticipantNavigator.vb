@@ -75,14 +75,18 @@ Namespace Infrastructure.Control
             End Set
         End Property
 
-        ''' <summary>
-        ''' The record navigator under this one. While this navigator moves to another
-        ''' participant, the record navigator's BindingSource has its pending edit (or add) ended
-        ''' and its bindings held, then refreshed once for the new participant's records: Mono's
-        ''' CurrencyManager otherwise pushes a record position the new list may not have to the
-        ''' bound controls (IndexOutOfRangeException "list position").
-        ''' </summary>
+        ''' <summary>The record navigator under this one, on the participant's records.</summary>
         Public Property MychildNavigator As NavigatorUserControl
+
+        ''' <summary>
+        ''' Mono keeps the record position when the participant's records replace the list; the
+        ''' first record is made current before, as a position the new records surely have.
+        ''' </summary>
+        Public Sub KeepRecordPositionValid()
+            If MychildNavigator IsNot Nothing AndAlso MychildNavigator.BindingSource IsNot Nothing AndAlso MychildNavigator.BindingSource.Position > 0 Then
+                MychildNavigator.BindingSource.Position = 0
+            End If
+        End Sub
 
         Private Sub FillCombo()
             _syncing = True
@@ -124,20 +128,8 @@ Namespace Infrastructure.Control
 
         Private Sub MoveTo(position As Integer)
             If _bindingSource Is Nothing OrElse Not _enableNavigation OrElse position < 0 OrElse position >= _bindingSource.Count Then Return
-            If position = _bindingSource.Position Then Return
-            Dim records As BindingSource = If(MychildNavigator Is Nothing, Nothing, MychildNavigator.BindingSource)
-            If records Is Nothing Then
-                _bindingSource.Position = position
-                Return
-            End If
-            records.EndEdit()
-            records.SuspendBinding()
-            Try
-                _bindingSource.Position = position
-            Finally
-                records.ResumeBinding()
-                records.ResetBindings(False)
-            End Try
+            KeepRecordPositionValid()
+            _bindingSource.Position = position
         End Sub
 
         Private Sub OnListChanged(sender As Object, e As ListChangedEventArgs) Handles _bindingSource.ListChanged

@@ -1,0 +1,243 @@
+Imports System.IO
+Imports Xunit
+Imports TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities
+Imports TALMEBEX.LoginController.Interface.Services
+
+''' <summary>One test a job of the panel, through the window the start builds.</summary>
+Public Class JobTests
+
+    ''' <summary>An infant with a birth measurement (5.2 lb at 35 weeks) and a low weight-for-length.</summary>
+    Private Shared Function SmallInfant() As cParticipant
+        Dim infant As cParticipant = Person("I", 3, name:="Mia")
+        Dim birth As cAnthro = Measure(infant, 100)
+        birth.BirthMeasureIn = True
+        birth.WeightLBS = 5.2D
+        birth.WeeksGestationNr = 35
+        Measure(infant, 5, weightForLength:=2.0F)
+        Return infant
+    End Function
+
+    <Fact>
+    Public Sub OpenThePanelOnAFamily()
+        Dim infant As cParticipant = SmallInfant()
+        Record(infant, 20, "141A", "802")
+        Using panel As New Panel(Family(infant, Person("C", 30)))
+            Assert.Equal("Mia", panel.Participant.Name)
+            Assert.Equal("Infant", panel.Control(Of Label)("lblCategoryData").Text)
+            Assert.Equal({"141A", "802"}, panel.GridCodes())
+            Dim tree As TreeView = panel.Control(Of TreeView)("trvAvailableRisks")
+            Assert.Equal({"Anthropometric", "Biochemical", "Clinical/Health/Medical", "Other"}, tree.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text))
+            Assert.True(panel.Navigator.NavigatorAddIsEnabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MoveBetweenParticipantsAndRecords()
+        Dim infant As cParticipant = SmallInfant()
+        Record(infant, 60, "141A")
+        Record(infant, 20, "802")
+        Dim child As cParticipant = Person("C", 30, name:="Noah")
+        Record(child, 10, "113")
+        Using panel As New Panel(Family(infant, child))
+            Assert.Equal({"141A"}, panel.GridCodes())
+            panel.ClickNavigator(">")
+            Assert.Equal({"802"}, panel.GridCodes())
+            panel.NextParticipant()
+            Assert.Equal("Noah", panel.Participant.Name)
+            Assert.Equal("Child", panel.Control(Of Label)("lblCategoryData").Text)
+            Assert.Equal({"113"}, panel.GridCodes())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AddARecordForTheCurrentCertification()
+        Dim infant As cParticipant = SmallInfant()
+        Record(infant, 60, "141A")
+        Using panel As New Panel(Family(infant))
+            panel.ClickNavigator("&Add")
+            Assert.Equal(2, panel.Participant.cRiskHeaderList.Count)
+            Assert.True(panel.Header.isNew)
+            Assert.Equal(panel.Participant.CurrentCertification.ID, panel.Header.Cert_ID)
+            Assert.Empty(panel.GridCodes())
+            Assert.True(panel.Control(Of Button)("btnDetermineRisk").Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DetermineRiskAssignsTheRisksTheRecordsMeet()
+        Using panel As New Panel(Family(SmallInfant()))
+            panel.ClickNavigator("&Add")
+            panel.Click("btnDetermineRisk")
+            Assert.Equal({"103B", "141A", "142A"}, panel.GridCodes())
+            Assert.True(panel.Header.HighRiskIn)
+            Assert.Equal("Priority: 1", panel.Control(Of Label)("lblPriority").Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AddAndRemoveAHandEnteredRisk()
+        Using panel As New Panel(Family(SmallInfant()))
+            panel.ClickNavigator("&Add")
+            panel.Click("btnDetermineRisk")
+            panel.SelectAvailableRisk("904")
+            panel.Click("btnAddRisk")
+            Assert.Equal({"103B", "141A", "142A", "904"}, panel.GridCodes())
+            Dim grid As DataGridView = panel.Control(Of DataGridView)("grdAssignedRisks")
+            Assert.Equal("No", grid.Rows(3).Cells("colAutoAssigned").Value)
+            ' Only hand-entered risks can be removed.
+            grid.ClearSelection()
+            grid.Rows(0).Selected = True
+            grid.Rows(3).Selected = True
+            panel.Click("btnRemoveRisk")
+            Assert.Equal({"103B", "141A", "142A"}, panel.GridCodes())
+            Assert.Equal("904", panel.Header.cRiskDetDeletedList.Single().ParticipantRiskCd)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ViewAllAndViewCurrent()
+        Dim infant As cParticipant = SmallInfant()
+        Record(infant, 60, "141A")
+        Record(infant, 20, "802", "904")
+        Using panel As New Panel(Family(infant))
+            panel.Control(Of RadioButton)("rdoViewAll").Checked = True
+            Assert.Equal({"802", "904", "141A"}, panel.GridCodes())
+            Assert.True(panel.Control(Of DataGridView)("grdAssignedRisks").Columns("colRecordedDate").Visible)
+            panel.Control(Of RadioButton)("rdoViewCurrent").Checked = True
+            Assert.Equal({"141A"}, panel.GridCodes())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ResolveHighRisk()
+        Dim infant As cParticipant = SmallInfant()
+        Record(infant, 20, "141B").HighRiskIn = True
+        Using panel As New Panel(Family(infant))
+            Assert.True(panel.Control(Of Button)("btnEditHRResolved").Enabled)
+            panel.Click("btnEditHRResolved")
+            panel.Control(Of CheckBox)("chkHRResolved").Checked = True
+            Assert.True(panel.Header.HRResolvedIn)
+            Assert.Equal("Maria Lopez, RD", panel.Header.StaffPersonHRResolved)
+            Assert.Equal(Date.Today.ToString("MM/dd/yyyy"), panel.Control(Of Label)("lblHRResolvedDate").Text)
+            Assert.False(panel.Control(Of Button)("btnEditHRResolved").Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EditShowsValidationMessagesAndHoldsNavigation()
+        Dim infant As cParticipant = SmallInfant()
+        Record(infant, 20, "121A", "121B")
+        Using panel As New Panel(Family(infant))
+            panel.ClickNavigator("&Edit")
+            Assert.Contains(panel.Messages, Function(m) m.Contains("Risk 121A and Risk 121B cannot both"))
+            Assert.False(panel.Navigator.EnableNavigation)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DeleteARecordAfterConfirming()
+        Dim infant As cParticipant = SmallInfant()
+        Record(infant, 60, "141A")
+        Dim latest As cRiskHeader = Record(infant, 20, "802")
+        Using panel As New Panel(Family(infant))
+            panel.ClickNavigator(">")
+            Using dialogs As New Dialogs("No")
+                panel.ClickNavigator("&Delete")
+                Assert.Equal({"Confirm Deletion"}, dialogs.Asked)
+            End Using
+            Assert.Equal(2, panel.Participant.cRiskHeaderList.Count)
+            Using New Dialogs("Yes")
+                panel.ClickNavigator("&Delete")
+            End Using
+            Assert.Equal({"141A"}, panel.GridCodes())
+            Assert.Equal(latest.ID, panel.Participant.cRiskHeaderDeletedList.Single().ID)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SaveStampsTheStaffMemberAndReloads()
+        Using panel As New Panel(Family(SmallInfant()))
+            panel.ClickNavigator("&Add")
+            panel.Click("btnDetermineRisk")
+            Dim added As Guid = panel.Header.ID
+            panel.Command("Save")
+            Assert.Equal(added, panel.Header.ID)
+            Assert.False(panel.Header.isNew)
+            panel.Command("Refresh family")
+            Dim saved As cRiskHeader = panel.Participant.cRiskHeaderList.Single()
+            Assert.Equal(added, saved.ID)
+            Assert.Equal(New SignIn.SignInService().GetStfpID(), saved.UpdateStfpID)
+            Assert.Equal("Maria Lopez, RD", saved.ModifiedUserName)
+            Assert.Equal({"103B", "141A", "142A"}, panel.GridCodes())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LeavingWithAnEmptyRecordAsksAboutEligibility()
+        Dim infant As cParticipant = SmallInfant()
+        Record(infant, 60, "141A")
+        Using panel As New Panel(Family(infant))
+            panel.ClickNavigator("&Add")
+            Using dialogs As New Dialogs("Yes", "No")
+                panel.Command("Close")
+                Assert.Equal({"Check Eligibility", "Income Eligibility"}, dialogs.Asked)
+            End Using
+            Assert.Equal(1, panel.Participant.cRiskHeaderList.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheEligibilityPopupsAnswerKeepsOrDropsAnEmptyRecord()
+        Dim woman As cParticipant = Person("N", 300)
+        Using panel As New Panel(Family(woman))
+            For Each answer As String In {"Yes", "Cancel", "No"}
+                If panel.Header Is Nothing Then panel.ClickNavigator("&Add")
+                Using New Dialogs(answer)
+                    panel.Click("btnDetermineRisk")
+                End Using
+                Assert.Equal(If(answer = "No", 0, 1), panel.Participant.cRiskHeaderList.Count)
+                Assert.Null(panel.DataModule.EligibilityCheckIsEligible)
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ShowOverAgeAndDeceased()
+        Dim deceased As cParticipant = Person("C", 30, name:="Deceased")
+        deceased.DeceasedIn = True
+        Using panel As New Panel(Family(SmallInfant(), deceased, Person("C", 61)))
+            Dim participants As BindingSource = panel.Control(Of BindingSource)("bsParticipant")
+            Assert.Equal(1, participants.Count)
+            panel.Command("Show over-age and deceased")
+            Assert.Equal(3, participants.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RefreshFamilyShowsWhatTheFileNowHolds()
+        Dim infant As cParticipant = SmallInfant()
+        Using panel As New Panel(Family(infant))
+            Record(infant, 10, "904")
+            File.WriteAllText(panel.FamilyFile, Newtonsoft.Json.JsonConvert.SerializeObject(Family(infant)))
+            panel.Command("Refresh family")
+            Assert.Equal({"904"}, panel.GridCodes())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AccessRightsOfTheSignedInStaffMember()
+        Dim staffFile As String = Path.GetTempFileName()
+        File.WriteAllText(staffFile, "{""SignedInStfpID"": ""8a41d2e7-2c9f-4b6e-a1d3-5f7e9b0c2d14"", ""Staff"": [], ""Access"": [" &
+            "{""StfpID"": ""8a41d2e7-2c9f-4b6e-a1d3-5f7e9b0c2d14"", ""Unit"": ""AS Risk"", ""CanAdd"": true, ""CanEdit"": false, ""CanDelete"": false}]}")
+        Dim infant As cParticipant = SmallInfant()
+        Record(infant, 20, "141B").HighRiskIn = True
+        Using panel As New Panel(Family(infant), Sub(w) w.Services.Add(Of ILoginService)(New SignIn.SignInService(staffFile)))
+            Assert.True(panel.Navigator.NavigatorAddIsEnabled)
+            Assert.False(panel.Navigator.NavigatorEditIsEnabled)
+            Assert.False(panel.Navigator.NavigatorDeleteIsEnabled)
+            Assert.False(panel.Control(Of Button)("btnEditHRResolved").Enabled)
+        End Using
+        File.Delete(staffFile)
+    End Sub
+
+End Class
