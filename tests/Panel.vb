@@ -9,6 +9,9 @@ Imports TALMEBEX.Infrastructure.Control
 Imports TALMEBEX.Risk
 Imports TALMEBEX.Shell
 
+' The windows share one screen and one message loop: one test at a time.
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>The Risk panel as the start joins it, on a family file the test writes.</summary>
 Friend NotInheritable Class Panel
     Implements IDisposable
