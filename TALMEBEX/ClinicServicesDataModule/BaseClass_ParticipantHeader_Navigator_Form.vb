@@ -112,8 +112,10 @@ Namespace ClinicServicesDataModule
             lblGAAData = HeaderLabel(294, 23, 110, String.Empty)
             lblLastFB = HeaderLabel(492, 23, 70, "Last FB:", True)
             lblLastFBData = HeaderLabel(564, 23, 64, String.Empty)
-            lblLastFB.Visible = False
-            lblLastFBData.Visible = False
+            ' The family file holds no benefit issuance or gestation-adjusted age.
+            For Each unused As Label In {lblLastFB, lblLastFBData, lblGAA, lblGAAData}
+                unused.Visible = False
+            Next
             lblWICStatusData.DataBindings.Add(New WicBinding("Text", bsParticipant, "WICStatus", True))
 
             Dim indicators As New FlowLayoutPanel With {.Location = New Point(628, 22), .Size = New Size(168, 20), .WrapContents = False}
@@ -250,15 +252,11 @@ Namespace ClinicServicesDataModule
             If participant IsNot Nothing AndAlso participant.IsPregnant Then pregnancy = participant.CurrentPregnancy
             Dim lmp As Date? = Nothing
             If pregnancy IsNot Nothing AndAlso pregnancy.LastMenstrualPeriod.HasValue Then lmp = pregnancy.LastMenstrualPeriod.Value.DateTime.Date
-            Dim adjustedAge As String = If(participant Is Nothing, String.Empty, GestationAdjustedAge(participant))
 
             lblCategoryData.Text = If(participant Is Nothing, String.Empty, CategoryText(participant))
             lblBFDescriptionData.Text = If(participant IsNot Nothing AndAlso participant.IsInfant, If(participant.BreastfedIn, "Breastfed", "Not breastfed"), String.Empty)
             lblDOBData.Text = If(participant IsNot Nothing AndAlso participant.BirthDtDate.HasValue, participant.BirthDtDate.Value.ToString("MM/dd/yyyy"), String.Empty)
             lblAgeData.Text = If(participant Is Nothing, String.Empty, AgeText(participant))
-            lblGAAData.Text = adjustedAge
-            lblGAA.Visible = adjustedAge.Length > 0
-            lblGAAData.Visible = adjustedAge.Length > 0
             lblWeeksGestData.Text = If(lmp.HasValue, participant.WeeksGestation.ToString("0"), String.Empty)
             lblEDDData.Text = If(lmp.HasValue, lmp.Value.AddDays(280).ToString("MM/dd/yyyy"), String.Empty)
             For Each label As Label In {lblWeeksGest, lblWeeksGestData, lblEDD, lblEDDData}
@@ -312,17 +310,6 @@ Namespace ClinicServicesDataModule
             Return (months \ 12) & " years"
         End Function
 
-        ''' <summary>
-        ''' Age counted from the due date instead of the birth date, for an infant or child under
-        ''' two years born before 37 weeks (weeks from the birth measurement); "" otherwise.
-        ''' </summary>
-        Private Shared Function GestationAdjustedAge(participant As cParticipant) As String
-            If Not (participant.IsInfant OrElse participant.IsChild) OrElse Not participant.BirthDtDate.HasValue OrElse participant.AgeInMonths >= 24 Then Return String.Empty
-            Dim birth As cAnthro = participant.CurrentBirthAnthro
-            If birth Is Nothing OrElse Not birth.WeeksGestationNr.HasValue OrElse birth.WeeksGestationNr.Value >= 37 Then Return String.Empty
-            Dim dueDate As Date = participant.BirthDtDate.Value.AddDays((40 - birth.WeeksGestationNr.Value) * 7)
-            Return MonthsText(Math.Max(0, cParticipant.CalculateAgeInMonths(dueDate, Date.Today)))
-        End Function
 #End Region
 
 #Region "Record navigator"
