@@ -13,9 +13,7 @@ Namespace RiskController
 
         ''' <summary>A new list each call; activeOnly keeps the codes whose status is "A".</summary>
         Public Function GetRisks(activeOnly As Boolean) As ClientList(Of cParticipantRiskCode) Implements IRiskService.GetRisks
-            Dim result As New ClientList(Of cParticipantRiskCode)
-            result.AddRange(_risks.Where(Function(risk) Not activeOnly OrElse risk.Status.Trim().ToUpper() = "A"))
-            Return result
+            Return New ClientList(Of cParticipantRiskCode)(_risks.Where(Function(risk) Not activeOnly OrElse risk.Status.Trim().ToUpper() = "A"))
         End Function
     End Class
 

@@ -13,16 +13,12 @@ Namespace WaitListController
 
         ''' <summary>The rules without a local agency.</summary>
         Public Function GetStatewideWaitList() As ClientList(Of cWaitListCriteria) Implements IWaitListService.GetStatewideWaitList
-            Dim result As New ClientList(Of cWaitListCriteria)
-            result.AddRange(_rules.Where(Function(rule) Not rule.LocalAgencyId.HasValue))
-            Return result
+            Return New ClientList(Of cWaitListCriteria)(_rules.Where(Function(rule) Not rule.LocalAgencyId.HasValue))
         End Function
 
         ''' <summary>The rules of that local agency.</summary>
         Public Function GetWaitListByLAID(localAgencyId As Integer) As ClientList(Of cWaitListCriteria) Implements IWaitListService.GetWaitListByLAID
-            Dim result As New ClientList(Of cWaitListCriteria)
-            result.AddRange(_rules.Where(Function(rule) rule.LocalAgencyId.HasValue AndAlso rule.LocalAgencyId.Value = localAgencyId))
-            Return result
+            Return New ClientList(Of cWaitListCriteria)(_rules.Where(Function(rule) rule.LocalAgencyId.HasValue AndAlso rule.LocalAgencyId.Value = localAgencyId))
         End Function
     End Class
 

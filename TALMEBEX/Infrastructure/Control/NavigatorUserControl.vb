@@ -228,7 +228,7 @@ Namespace Infrastructure.Control
                 cboNavigator.Items.Clear()
                 If _bindingSource IsNot Nothing Then
                     For Each item As Object In _bindingSource
-                        cboNavigator.Items.Add(TextOf(item))
+                        cboNavigator.Items.Add(TextOf(item, _displayMember))
                     Next
                 End If
             Finally
@@ -237,10 +237,11 @@ Namespace Infrastructure.Control
             SyncPosition()
         End Sub
 
-        Private Function TextOf(item As Object) As String
+        ''' <summary>The item's value of that property as text ("" member = the item's ToString).</summary>
+        Friend Shared Function TextOf(item As Object, member As String) As String
             If item Is Nothing Then Return String.Empty
-            If _displayMember.Length = 0 Then Return item.ToString()
-            Dim prop As PropertyDescriptor = TypeDescriptor.GetProperties(item).Find(_displayMember, True)
+            If member.Length = 0 Then Return item.ToString()
+            Dim prop As PropertyDescriptor = TypeDescriptor.GetProperties(item).Find(member, True)
             Dim value As Object = If(prop Is Nothing, item, prop.GetValue(item))
             Return If(value Is Nothing, String.Empty, value.ToString())
         End Function

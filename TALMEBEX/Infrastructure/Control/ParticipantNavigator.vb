@@ -82,9 +82,7 @@ Namespace Infrastructure.Control
                 cboParticipants.Items.Clear()
                 If _bindingSource IsNot Nothing Then
                     For Each item As Object In _bindingSource
-                        Dim prop As PropertyDescriptor = If(item Is Nothing, Nothing, TypeDescriptor.GetProperties(item).Find("Name", True))
-                        Dim value As Object = If(prop Is Nothing, item, prop.GetValue(item))
-                        cboParticipants.Items.Add(If(value Is Nothing, String.Empty, value.ToString()))
+                        cboParticipants.Items.Add(NavigatorUserControl.TextOf(item, "Name"))
                     Next
                 End If
             Finally
