@@ -39,9 +39,13 @@ Public Class JobTests
         Dim child As cParticipant = Person("C", 30, name:="Noah")
         Record(child, 10, "113")
         Using panel As New Panel(Family(infant, child))
+            Dim grid As DataGridView = panel.Control(Of DataGridView)("grdAssignedRisks")
             Assert.Equal({"141A"}, panel.GridCodes())
+            ' The first record of the certification is the one that led to it.
+            Assert.Equal("Yes", grid.Rows(0).Cells("colCertification").Value)
             panel.ClickNavigator(">")
             Assert.Equal({"802"}, panel.GridCodes())
+            Assert.Equal("No", grid.Rows(0).Cells("colCertification").Value)
             panel.NextParticipant()
             Assert.Equal("Noah", panel.Participant.Name)
             Assert.Equal("Child", panel.Control(Of Label)("lblCategoryData").Text)

@@ -1,3 +1,4 @@
+Imports TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities
 Imports TALMEBEX.RiskDeterminationController.Interface.BusinessEntities
 Imports TALMEBEX.RiskDeterminationController.Interface.Services
 
@@ -244,7 +245,7 @@ Namespace RiskDeterminationController
             Implements IRiskDeterminationService.IsAtRisk331A
             If Not (isPregnant OrElse isBreastfeeding OrElse isNotBreastfeeding) Then Return False
             If Not lastMenstrualPeriod.HasValue OrElse Not birthDate.HasValue Then Return False
-            Return CompletedYears(birthDate.Value, lastMenstrualPeriod.Value) < 16
+            Return cParticipant.CalculateAgeInYears(birthDate.Value, lastMenstrualPeriod.Value) < 16
         End Function
 
         ''' <summary>16 to 20 at the last menstrual period.</summary>
@@ -252,7 +253,7 @@ Namespace RiskDeterminationController
                                      lastMenstrualPeriod As Date?, birthDate As Date) As Boolean _
             Implements IRiskDeterminationService.IsAtRisk331B
             If Not (isPregnant OrElse isBreastfeeding OrElse isNotBreastfeeding) OrElse Not lastMenstrualPeriod.HasValue Then Return False
-            Dim age = CompletedYears(birthDate, lastMenstrualPeriod.Value)
+            Dim age = cParticipant.CalculateAgeInYears(birthDate, lastMenstrualPeriod.Value)
             Return age >= 16 AndAlso age <= 20
         End Function
 
@@ -363,7 +364,7 @@ Namespace RiskDeterminationController
         Public Function IsAtRisk602F(isPregnant As Boolean, isBreastfeeding As Boolean, birthDate As Date?,
                                      interview338Exists As Boolean) As Boolean _
             Implements IRiskDeterminationService.IsAtRisk602F
-            Return birthDate.HasValue AndAlso CompletedYears(birthDate.Value, Date.Today) >= 40 AndAlso
+            Return birthDate.HasValue AndAlso cParticipant.CalculateAgeInYears(birthDate.Value, Date.Today) >= 40 AndAlso
                    (isBreastfeeding OrElse (isPregnant AndAlso interview338Exists))
         End Function
 
@@ -413,15 +414,6 @@ Namespace RiskDeterminationController
         ''' <summary>Today is before 6 months after the delivery; an unknown delivery date counts as under 6 months.</summary>
         Private Shared Function UnderSixMonthsPostpartum(postDeliveryDate As Date?) As Boolean
             Return Not postDeliveryDate.HasValue OrElse Date.Today < postDeliveryDate.Value.Date.AddMonths(6)
-        End Function
-
-        ''' <summary>Completed years of age on the given day.</summary>
-        Private Shared Function CompletedYears(birthDate As Date, onDate As Date) As Integer
-            Dim years = onDate.Year - birthDate.Year
-            If onDate.Month < birthDate.Month OrElse (onDate.Month = birthDate.Month AndAlso onDate.Day < birthDate.Day) Then
-                years -= 1
-            End If
-            Return years
         End Function
 
 #End Region
