@@ -140,7 +140,7 @@ Namespace CSViewModule
         ''' </summary>
         Protected Sub DetermineCertificationFor11MonthOld(asOf As DateTime, certifyAsChild As Boolean, isBreastfeedingPanelActive As Boolean, participant As cParticipant)
             If participant.IsInfant AndAlso cParticipant.CalculateAgeInMonths(participant.BirthDtDate, asOf) = 11 Then
-                Dim certification As cCertification = participant.cApplicationList.SelectMany(Function(a) a.cCertificationList).LastOrDefault(Function(c) c.Covers(asOf))
+                Dim certification As cCertification = participant.CertificationCovering(asOf)
                 If certification IsNot Nothing Then
                     certification.CertificationCategoryCd = If(certifyAsChild AndAlso Not isBreastfeedingPanelActive, "C", "I")
                 End If

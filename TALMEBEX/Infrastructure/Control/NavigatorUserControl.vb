@@ -208,16 +208,18 @@ Namespace Infrastructure.Control
             If CurrentItem() IsNot _editedItem Then EndEditing()
         End Sub
 
+        Private Function CurrentItem() As Object
+            Return CurrentOf(_bindingSource)
+        End Function
+
         ''' <summary>
-        ''' BindingSource.Current, or Nothing when the position is outside the list. Mono's
+        ''' The source's Current, or Nothing when its position is outside the list: Mono's
         ''' BindingSource throws from Current while a chained list changes from empty to filled
         ''' (position still -1 with items present), and raises its events in that state.
         ''' </summary>
-        Private Function CurrentItem() As Object
-            If _bindingSource Is Nothing Then Return Nothing
-            Dim position As Integer = _bindingSource.Position
-            If position < 0 OrElse position >= _bindingSource.Count Then Return Nothing
-            Return _bindingSource.Current
+        Friend Shared Function CurrentOf(source As BindingSource) As Object
+            If source Is Nothing OrElse source.Position < 0 OrElse source.Position >= source.Count Then Return Nothing
+            Return source.Current
         End Function
 #End Region
 

@@ -150,10 +150,15 @@ Namespace ClinicServicesDataModule.Interface.BusinessEntities
             End Get
         End Property
 
+        ''' <summary>The certification covering that date, Nothing when none does.</summary>
+        Public Function CertificationCovering(asOf As Date) As cCertification
+            Return Certifications.LastOrDefault(Function(c) c.Covers(asOf))
+        End Function
+
         ''' <summary>The certification in force today.</summary>
         Public ReadOnly Property CurrentCertification As cCertification
             Get
-                Return Certifications.LastOrDefault(Function(c) c.Covers(Date.Today))
+                Return CertificationCovering(Date.Today)
             End Get
         End Property
 
@@ -173,7 +178,7 @@ Namespace ClinicServicesDataModule.Interface.BusinessEntities
         End Property
 
         Private Function CertificationCategory(asOf As Date) As String
-            Dim certification As cCertification = Certifications.LastOrDefault(Function(c) c.Covers(asOf))
+            Dim certification As cCertification = CertificationCovering(asOf)
             Return If(certification Is Nothing OrElse certification.CertificationCategoryCd Is Nothing, String.Empty, certification.CertificationCategoryCd.Trim().ToUpper())
         End Function
 
