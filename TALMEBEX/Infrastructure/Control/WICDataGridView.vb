@@ -10,6 +10,30 @@ Namespace Infrastructure.Control
         Public Property RowEditing As Integer = -1
         Public Property RowValid As Boolean = True
 
+        Private WithEvents _rows As BindingSource
+        Private ReadOnly _chainedOn As New List(Of CurrencyManager)
+
+        ''' <summary>
+        ''' When another record's list replaces the rows of a chained BindingSource, Mono keeps the
+        ''' old row position and the grid moves to it, which throws when the new list is shorter.
+        ''' The first row is made current before the record, or any list above it, changes.
+        ''' </summary>
+        Protected Overrides Sub OnDataSourceChanged(e As EventArgs)
+            If TypeOf DataSource Is BindingSource Then _rows = CType(DataSource, BindingSource) : OnRowsChained(_rows, e)
+            MyBase.OnDataSourceChanged(e)
+        End Sub
+
+        Private Sub OnRowsChained(sender As Object, e As EventArgs) Handles _rows.DataSourceChanged
+            Dim parent As BindingSource = TryCast(_rows.DataSource, BindingSource)
+            Do While parent IsNot Nothing
+                If Not _chainedOn.Contains(parent.CurrencyManager) Then
+                    _chainedOn.Add(parent.CurrencyManager)
+                    AddHandler parent.CurrencyManager.CurrentChanged, Sub() If _rows.Count > 0 Then _rows.Position = 0
+                End If
+                parent = TryCast(parent.DataSource, BindingSource)
+            Loop
+        End Sub
+
     End Class
 
 End Namespace
