@@ -214,11 +214,21 @@ Public Class JobTests
     Public Sub ShowOverAgeAndDeceased()
         Dim deceased As cParticipant = Person("C", 30, name:="Deceased")
         deceased.DeceasedIn = True
-        Using panel As New Panel(Family(SmallInfant(), deceased, Person("C", 61)))
+        Record(deceased, 10, "113")
+        Dim infant As cParticipant = SmallInfant()
+        Record(infant, 20, "141A")
+        Using panel As New Panel(Family(infant, deceased, Person("C", 61)))
             Dim participants As BindingSource = panel.Control(Of BindingSource)("bsParticipant")
             Assert.Equal(1, participants.Count)
             panel.Command("Show over-age and deceased")
             Assert.Equal(3, participants.Count)
+            panel.NextParticipant()
+            Assert.Equal({"113"}, panel.GridCodes())
+            ' Turned off while a deceased participant is shown: the first current one is.
+            panel.Command("Show over-age and deceased")
+            Assert.Equal(1, participants.Count)
+            Assert.Equal("Mia", panel.Participant.Name)
+            Assert.Equal({"141A"}, panel.GridCodes())
         End Using
     End Sub
 
