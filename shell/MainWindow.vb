@@ -30,6 +30,8 @@ Public Class MainWindow
     Public Sub New(workItem As WorkItem)
         _workItem = workItem
         Text = "WIC Clinic Services - Risk"
+        ' Liberation Sans (fonts-liberation) stands for Arial with its metrics, near the designer's Microsoft Sans Serif.
+        Font = New Drawing.Font("Arial", 8.25F)
         ClientSize = New Drawing.Size(820, 720)
         Dim messages As New ListBox With {.Dock = DockStyle.Bottom, .Height = 90, .DataSource = DataModuleMessages()}
         Dim tools As New ToolStrip()
