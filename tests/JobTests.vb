@@ -165,19 +165,27 @@ Public Class JobTests
 
     <Fact>
     Public Sub SaveStampsTheStaffMemberAndReloads()
-        Using panel As New Panel(Family(SmallInfant()))
+        Dim child As cParticipant = Person("C", 30, name:="Noah")
+        Record(child, 10, "113")
+        Using panel As New Panel(Family(SmallInfant(), child))
             panel.ClickNavigator("&Add")
             panel.Click("btnDetermineRisk")
             Dim added As Guid = panel.Header.ID
             panel.Command("Save")
             Assert.Equal(added, panel.Header.ID)
             Assert.False(panel.Header.isNew)
+            ' Save ends the adding: the record is read-only and names who saved it.
+            Assert.False(panel.Navigator.CurrentlyAdding)
+            Assert.False(panel.Control(Of Button)("btnDetermineRisk").Enabled)
+            Assert.Equal("Maria Lopez, RD", panel.Control(Of Label)("lblModifiedUser").Text)
             panel.Command("Refresh family")
             Dim saved As cRiskHeader = panel.Participant.cRiskHeaderList.Single()
             Assert.Equal(added, saved.ID)
             Assert.Equal(New SignIn.SignInService().GetStfpID(), saved.UpdateStfpID)
             Assert.Equal("Maria Lopez, RD", saved.ModifiedUserName)
             Assert.Equal({"103B", "141A", "142A"}, panel.GridCodes())
+            panel.NextParticipant()
+            Assert.False(panel.Control(Of Button)("btnDetermineRisk").Enabled)
         End Using
     End Sub
 

@@ -50,6 +50,8 @@ Namespace CSViewModule
             PrepareToSave()
             If Not Save() Then
                 AppendErrorMessages(New List(Of String) From {"Error: the family could not be saved."})
+            ElseIf TypeOf View Is ClinicServicesDataModule.BaseClass_ParticipantHeader_Navigator_Form Then
+                CType(CObj(View), ClinicServicesDataModule.BaseClass_ParticipantHeader_Navigator_Form).EndAddingOrEditing()
             End If
         End Sub
 

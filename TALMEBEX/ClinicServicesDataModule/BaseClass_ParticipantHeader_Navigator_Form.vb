@@ -317,13 +317,20 @@ Namespace ClinicServicesDataModule
             OnEditItemClick()
         End Sub
 
-        ''' <summary>A deleted record ends the adding or editing: the form is locked and security re-applied.</summary>
         Private Sub OnNavigatorDeleteItemClick(sender As Object, e As EventArgs) Handles baseNavigatorUserControl.DeleteItemClick
-            If DeleteItem() Then
-                NavigatorControl.EndEditing()
-                MakeReadOnly(True)
-                SetSecurity()
-            End If
+            If DeleteItem() Then EndAddingOrEditing()
+        End Sub
+
+        ''' <summary>
+        ''' A deleted or saved record ends the adding or editing: validation stops, the record's
+        ''' labels show what the save stamped, the form is locked and security re-applied.
+        ''' </summary>
+        Friend Sub EndAddingOrEditing()
+            NavigatorControl.EndEditing()
+            _enableValidate = False
+            If NavigatorControl.BindingSource IsNot Nothing Then NavigatorControl.BindingSource.ResetBindings(False)
+            MakeReadOnly(True)
+            SetSecurity()
         End Sub
 
         ''' <summary>Edit was clicked (after the form was unlocked): the navigator enters its editing state.</summary>
