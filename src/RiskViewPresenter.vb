@@ -388,9 +388,8 @@ Partial Public Class RiskViewPresenter
         For Each part As cParticipant In _datamodule.BenefitFamily.AllParticipants
             For Each riskHeader As cRiskHeader In part.cRiskHeaderList
                 If (riskHeader.HRResolvedStfpID.HasValue) Then
-                    ' A staff name is looked up only for a non-empty ID when no name is set
-                    ' yet.
-                    If (Not riskHeader.HRResolvedStfpID.Value.Equals(Guid.Empty) AndAlso String.IsNullOrEmpty(riskHeader.StaffPersonHRResolved)) Then
+                    ' A staff name is looked up for every non-empty ID.
+                    If (Not riskHeader.HRResolvedStfpID.Value.Equals(Guid.Empty)) Then
                         riskHeader.StaffPersonHRResolved = GetHRResolvedStaffName(riskHeader.HRResolvedStfpID.Value)
                     Else
                         riskHeader.StaffPersonHRResolved = String.Empty

@@ -129,6 +129,9 @@ Public Class JobTests
             Assert.Equal("Maria Lopez, RD", panel.Header.StaffPersonHRResolved)
             Assert.Equal(Date.Today.ToString("MM/dd/yyyy"), panel.Control(Of Label)("lblHRResolvedDate").Text)
             Assert.False(panel.Control(Of Button)("btnEditHRResolved").Enabled)
+            ' Save reads the names again: the resolving staff member stays named.
+            panel.Command("Save")
+            Assert.Equal("Maria Lopez, RD", panel.Control(Of Label)("lblHRResolvedStaffID").Text)
         End Using
     End Sub
 
@@ -148,8 +151,11 @@ Public Class JobTests
         Dim infant As cParticipant = SmallInfant()
         Record(infant, 60, "141A")
         Dim latest As cRiskHeader = Record(infant, 20, "802")
+        latest.HighRiskIn = True
         Using panel As New Panel(Family(infant))
             panel.ClickNavigator(">")
+            Dim highRisk As Label = panel.Control(Of Label)("lblHighRiskInd")
+            Assert.True(highRisk.Visible)
             Using dialogs As New Dialogs("No")
                 panel.ClickNavigator("&Delete")
                 Assert.Equal({"Confirm Deletion"}, dialogs.Asked)
@@ -159,6 +165,8 @@ Public Class JobTests
                 panel.ClickNavigator("&Delete")
             End Using
             Assert.Equal({"141A"}, panel.GridCodes())
+            ' The header shows what the remaining record says.
+            Assert.False(highRisk.Visible)
             Assert.Equal(latest.ID, panel.Participant.cRiskHeaderDeletedList.Single().ID)
         End Using
     End Sub

@@ -323,12 +323,14 @@ Namespace ClinicServicesDataModule
 
         ''' <summary>
         ''' A deleted or saved record ends the adding or editing: validation stops, the record's
-        ''' labels show what the save stamped, the form is locked and security re-applied.
+        ''' labels show what the save stamped, the header what the remaining records say, the
+        ''' form is locked and security re-applied.
         ''' </summary>
         Friend Sub EndAddingOrEditing()
             NavigatorControl.EndEditing()
             _enableValidate = False
             If NavigatorControl.BindingSource IsNot Nothing Then NavigatorControl.BindingSource.ResetBindings(False)
+            UpdateParticipantHeader()
             MakeReadOnly(True)
             SetSecurity()
         End Sub
