@@ -38,7 +38,7 @@ Public Class JobTests
         Record(infant, 20, "802")
         Dim child As cParticipant = Person("C", 30, name:="Noah")
         Record(child, 10, "113")
-        Using panel As New Panel(Family(infant, child))
+        Using panel As New Panel(Family(infant, Person("C", 40, name:="Ava"), child))
             Dim grid As DataGridView = panel.Control(Of DataGridView)("grdAssignedRisks")
             Assert.Equal({"141A", "802", "904"}, panel.GridCodes())
             ' The first record of the certification is the one that led to it.
@@ -52,6 +52,10 @@ Public Class JobTests
             Assert.Equal(0, grid.CurrentCell.RowIndex)
             grid.CurrentCell = grid.Rows(2).Cells("colRisk")
             panel.NextParticipant()
+            ' A participant without records shows no record; the next one's risks show again.
+            Assert.Empty(panel.GridCodes())
+            Assert.Equal("", panel.Control(Of Label)("lblmodifiedDate").Text)
+            panel.NextParticipant()
             Assert.Equal("Noah", panel.Participant.Name)
             Assert.Equal("Child", panel.Control(Of Label)("lblCategoryData").Text)
             Assert.Equal({"113"}, panel.GridCodes())
@@ -61,14 +65,17 @@ Public Class JobTests
     <Fact>
     Public Sub AddARecordForTheCurrentCertification()
         Dim infant As cParticipant = SmallInfant()
-        Record(infant, 60, "141A")
         Using panel As New Panel(Family(infant))
             panel.ClickNavigator("&Add")
-            Assert.Equal(2, panel.Participant.cRiskHeaderList.Count)
+            Assert.Equal(1, panel.Participant.cRiskHeaderList.Count)
             Assert.True(panel.Header.isNew)
             Assert.Equal(panel.Participant.CurrentCertification.ID, panel.Header.Cert_ID)
             Assert.Empty(panel.GridCodes())
             Assert.True(panel.Control(Of Button)("btnDetermineRisk").Enabled)
+            ' The participant's first record shows the risks added to it.
+            panel.SelectAvailableRisk("904")
+            panel.Click("btnAddRisk")
+            Assert.Equal({"904"}, panel.GridCodes())
         End Using
     End Sub
 
@@ -149,7 +156,7 @@ Public Class JobTests
     <Fact>
     Public Sub DeleteARecordAfterConfirming()
         Dim infant As cParticipant = SmallInfant()
-        Record(infant, 60, "141A")
+        Record(infant, 60, "141A").MoreAssessmentIn = True
         Dim latest As cRiskHeader = Record(infant, 20, "802")
         latest.HighRiskIn = True
         Using panel As New Panel(Family(infant))
@@ -168,6 +175,13 @@ Public Class JobTests
             ' The header shows what the remaining record says.
             Assert.False(highRisk.Visible)
             Assert.Equal(latest.ID, panel.Participant.cRiskHeaderDeletedList.Single().ID)
+            Using New Dialogs("Yes")
+                panel.ClickNavigator("&Delete")
+            End Using
+            ' With the last record gone, no record's values stay.
+            Assert.Empty(panel.GridCodes())
+            Assert.False(panel.Control(Of CheckBox)("chkAdditionalAssessment").Checked)
+            Assert.Equal("", panel.Control(Of Label)("lblmodifiedDate").Text)
         End Using
     End Sub
 

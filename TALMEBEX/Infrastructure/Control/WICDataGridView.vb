@@ -34,6 +34,17 @@ Namespace Infrastructure.Control
             Loop
         End Sub
 
+        ''' <summary>
+        ''' Mono's grid finds its columns' properties only when it binds, not when its rows' item
+        ''' type changes (a chained BindingSource over an empty list takes a wrong one): it binds
+        ''' again then, as .NET's grid does.
+        ''' </summary>
+        Private Sub OnRowsChanged(sender As Object, e As ComponentModel.ListChangedEventArgs) Handles _rows.ListChanged
+            If e.ListChangedType <> ComponentModel.ListChangedType.PropertyDescriptorChanged OrElse DataSource IsNot _rows Then Return
+            DataSource = Nothing
+            DataSource = _rows
+        End Sub
+
     End Class
 
 End Namespace
