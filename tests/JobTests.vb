@@ -34,7 +34,7 @@ Public Class JobTests
     <Fact>
     Public Sub MoveBetweenParticipantsAndRecords()
         Dim infant As cParticipant = SmallInfant()
-        Record(infant, 60, "141A", "802", "904")
+        Record(infant, 25, "141A", "802", "904")
         Record(infant, 20, "802")
         Dim child As cParticipant = Person("C", 30, name:="Noah")
         Record(child, 10, "113")
@@ -52,9 +52,11 @@ Public Class JobTests
             Assert.Equal(0, grid.CurrentCell.RowIndex)
             grid.CurrentCell = grid.Rows(2).Cells("colRisk")
             panel.NextParticipant()
-            ' A participant without records shows no record; the next one's risks show again.
+            ' A participant without records shows no record, nor the infant's certification
+            ' category; the next one's risks show again.
             Assert.Empty(panel.GridCodes())
             Assert.Equal("", panel.Control(Of Label)("lblmodifiedDate").Text)
+            Assert.Equal("", panel.Control(Of Label)("lblCertCategoryData").Text)
             panel.NextParticipant()
             Assert.Equal("Noah", panel.Participant.Name)
             Assert.Equal("Child", panel.Control(Of Label)("lblCategoryData").Text)

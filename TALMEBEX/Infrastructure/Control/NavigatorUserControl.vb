@@ -59,11 +59,22 @@ Namespace Infrastructure.Control
         ''' When another list replaces the source's list, Mono's CurrencyManager keeps the old
         ''' list's position (-1 for an empty one) and its listeners (a BindingSource chained on
         ''' this one) read Current there, which throws when the new list has no such record. The
-        ''' first record is made current before they are told.
+        ''' first record is made current before they are told. When the new list is empty, Mono
+        ''' moves to -1 without CurrentChanged; the manager's own OnCurrentChanged raises it after
+        ''' that move, as .NET does, so the owner's handlers learn that no record is current.
         ''' </summary>
         Public Shared Sub KeepPositionOnRecords(source As BindingSource)
             Dim manager As CurrencyManager = source.CurrencyManager
-            AddHandler manager.MetaDataChanged, Sub() If manager.Count > 0 AndAlso (manager.Position < 0 OrElse manager.Position >= manager.Count) Then manager.Position = 0
+            Dim currentDropped As Boolean
+            AddHandler manager.MetaDataChanged, Sub()
+                                                    If manager.Count > 0 AndAlso (manager.Position < 0 OrElse manager.Position >= manager.Count) Then manager.Position = 0
+                                                    currentDropped = manager.Count = 0 AndAlso manager.Position >= 0
+                                                End Sub
+            AddHandler manager.PositionChanged, Sub()
+                                                    If Not currentDropped Then Return
+                                                    currentDropped = False
+                                                    GetType(CurrencyManager).GetMethod("OnCurrentChanged", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(manager, {EventArgs.Empty})
+                                                End Sub
         End Sub
 
 #Region "Properties"
