@@ -211,7 +211,7 @@ Partial Class RiskView
         '
         'lblPriorityData
         '
-        Me.lblPriorityData.Location = New System.Drawing.Point(592, 163)
+        Me.lblPriorityData.Location = New System.Drawing.Point(592, 240)
         Me.lblPriorityData.Name = "lblPriorityData"
         Me.extBase.SetNeverResize(Me.lblPriorityData, False)
         Me.extBase.SetRequired(Me.lblPriorityData, False)

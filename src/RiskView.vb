@@ -168,13 +168,9 @@ Public Class RiskView
     End Sub
 
     Private Sub BindingSourceRiskHeader_AddingNew(ByVal sender As Object, ByVal e As System.ComponentModel.AddingNewEventArgs) Handles BindingSourceRiskHeader.AddingNew
+        ' AddNew adds the new header and makes it current, so the CurrentChanged and
+        ' PositionChanged handlers run for it.
         e.NewObject = Me._presenter.NewRiskHeader()
-
-        'Then add it.
-        Me.BindingSourceRiskHeader.Add(e.NewObject)
-        ' MoveLast makes the new header current, so the CurrentChanged and PositionChanged
-        ' handlers run for it.
-        Me.BindingSourceRiskHeader.MoveLast()
         btnDetermineRisk.Focus()
 
     End Sub

@@ -98,7 +98,7 @@ Partial Public Class RiskViewPresenter
         Dim AgeAppropriate As Boolean = True
         Dim BenParticipant As cParticipant = Me.View.CurrentParticipant
         Dim currentRiskHeader As cRiskHeader = Me.View.CurrentRiskHeader
-        Dim LatestPregnancy As cPregnancy = BenParticipant.GetLatestPregnancy(currentRiskHeader.RecordedDt.Date)
+        Dim LatestPregnancy As cPregnancy = If(BenParticipant IsNot Nothing AndAlso currentRiskHeader IsNot Nothing, BenParticipant.GetLatestPregnancy(currentRiskHeader.RecordedDt.Date), Nothing)
 
         If BenParticipant IsNot Nothing AndAlso currentRiskHeader IsNot Nothing AndAlso riskCode IsNot Nothing AndAlso Not String.IsNullOrEmpty(riskCode.ParticipantRiskCd) Then
 

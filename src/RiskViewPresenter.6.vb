@@ -253,7 +253,8 @@ AssignRisk114:
                         End If
                     Case Else
                         'Sorting the anhtro with descending order  if there are more than one anthro after the current pregnancy
-                        lstAnthroList.SortList("CollectedDt", ListSortDirection.Descending)
+                        ' by the date each was kept by: collected, else recorded.
+                        lstAnthroList = New ClientList(Of cAnthro)(lstAnthroList.OrderByDescending(Function(anthro) If(anthro.CollectedDt, anthro.RecordedDt)))
                         If Not lstAnthroList.Item(0).WeightLBS Is Nothing Then
                             If Not lstAnthroList.Item(1).WeightLBS Is Nothing Then
                                 ' Flags when the latest weight is at least 2 lb below the

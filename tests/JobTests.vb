@@ -90,6 +90,21 @@ Public Class JobTests
             Assert.True(panel.Header.HighRiskIn)
             Assert.Equal("Priority: 1", panel.Control(Of Label)("lblPriority").Text)
         End Using
+        ' A pregnant woman's latest weight, kept by its recorded date, is 3 lb under the one before.
+        Dim woman As cParticipant = Person("P", 300)
+        woman.cPregnancyList.Add(New cPregnancy With {.EffectiveDt = DateTimeOffset.Now.AddDays(-150), .LastMenstrualPeriod = DateTimeOffset.Now.AddDays(-160), .PrepregnancyWtLB = 150D})
+        Measure(woman, 40).WeightLBS = 160D
+        Dim undated As cAnthro = Measure(woman, 5)
+        undated.CollectedDt = Nothing
+        undated.WeightLBS = 157D
+        Using panel As New Panel(Family(woman))
+            panel.ClickNavigator("&Add")
+            ' Without a risk the eligibility question comes up.
+            Using New Dialogs("Yes")
+                panel.Click("btnDetermineRisk")
+            End Using
+            Assert.Contains("132", panel.GridCodes())
+        End Using
     End Sub
 
     <Fact>

@@ -174,14 +174,6 @@ Public Class RuleTests
         Assert.Equal({"a", "a", "b"}, list.Select(Function(r) r.Name))
         list.SortList("At", ListSortDirection.Descending)
         Assert.Null(list(2).At)
-        ' A binding source adding the item its AddingNew handler already added keeps it once.
-        Dim source As New BindingSource With {.DataSource = list}
-        AddHandler source.AddingNew, Sub(s, e)
-                                         e.NewObject = New Row With {.Name = "new"}
-                                         source.Add(e.NewObject)
-                                     End Sub
-        source.AddNew()
-        Assert.Equal(1, list.Where(Function(r) r.Name = "new").Count())
     End Sub
 
     <Fact>

@@ -61,11 +61,13 @@ Namespace Infrastructure.Control
         ''' this one) read Current there, which throws when the new list has no such record. The
         ''' first record is made current before they are told. When the new list is empty, Mono
         ''' moves to -1 without CurrentChanged; the manager's own OnCurrentChanged raises it after
-        ''' that move, as .NET does, so the owner's handlers learn that no record is current.
+        ''' that move, as .NET does, so the owner's handlers learn that no record is current. It
+        ''' does the same after moving from -1 onto a record added to an empty list.
         ''' </summary>
         Public Shared Sub KeepPositionOnRecords(source As BindingSource)
             Dim manager As CurrencyManager = source.CurrencyManager
             Dim currentDropped As Boolean
+            Dim raiseCurrentChanged As Action = Sub() GetType(CurrencyManager).GetMethod("OnCurrentChanged", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(manager, {EventArgs.Empty})
             AddHandler manager.MetaDataChanged, Sub()
                                                     If manager.Count > 0 AndAlso (manager.Position < 0 OrElse manager.Position >= manager.Count) Then manager.Position = 0
                                                     currentDropped = manager.Count = 0 AndAlso manager.Position >= 0
@@ -73,8 +75,11 @@ Namespace Infrastructure.Control
             AddHandler manager.PositionChanged, Sub()
                                                     If Not currentDropped Then Return
                                                     currentDropped = False
-                                                    GetType(CurrencyManager).GetMethod("OnCurrentChanged", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(manager, {EventArgs.Empty})
+                                                    raiseCurrentChanged()
                                                 End Sub
+            AddHandler source.ListChanged, Sub(sender, e)
+                                               If e.ListChangedType = ListChangedType.ItemAdded AndAlso manager.Count = 1 Then raiseCurrentChanged()
+                                           End Sub
         End Sub
 
 #Region "Properties"
@@ -313,13 +318,14 @@ Namespace Infrastructure.Control
         End Sub
 
         ''' <summary>
-        ''' Adds a record through the BindingSource (its AddingNew handler builds it), marks it as
-        ''' being added, then tells the owner.
+        ''' Adds a record through the BindingSource (its AddingNew handler builds it), makes it
+        ''' current as .NET's AddNew does (Mono's leaves the position), marks it as being added,
+        ''' then tells the owner.
         ''' </summary>
         Private Sub OnAddClick(sender As Object, e As EventArgs)
             If _bindingSource Is Nothing Then Return
             If Not _bindingSource.AllowNew Then _bindingSource.AllowNew = True
-            _bindingSource.AddNew()
+            _bindingSource.Position = _bindingSource.IndexOf(_bindingSource.AddNew())
             _editedItem = CurrentItem()
             _currentlyEditing = False
             _currentlyAdding = _editedItem IsNot Nothing

@@ -9,7 +9,6 @@ Namespace Infrastructure.Interface.BusinessEntities
     ''' </summary>
     Public Class ClientList(Of T)
         Inherits List(Of T)
-        Implements IList
 
         Public Sub New()
         End Sub
@@ -44,15 +43,6 @@ Namespace Infrastructure.Interface.BusinessEntities
             Clear()
             AddRange(sorted)
         End Sub
-
-        ''' <summary>
-        ''' A BindingSource adds the object its AddingNew handler already put in the list; the
-        ''' same instance is kept once.
-        ''' </summary>
-        Private Function AddFromBinding(value As Object) As Integer Implements IList.Add
-            If Not Contains(CType(value, T)) Then Add(CType(value, T))
-            Return IndexOf(CType(value, T))
-        End Function
 
         Private Shared Function FindProperty(name As String) As PropertyInfo
             Return GetType(T).GetProperty(name, BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.IgnoreCase)
