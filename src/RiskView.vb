@@ -484,6 +484,8 @@ Public Class RiskView
         Dim proceed As Boolean = Me._presenter.ConfirmDeletion("Risk record")
         If proceed = True Then
             Me._validationOK = True
+            Me.NavigatorControl.EnableNavigation = _validationOK
+            bngPrimary.EnableNavigation = _validationOK
             If Me.CurrentRiskHeader IsNot Nothing Then
                 ' Validation is turned off before RemoveCurrent, so CurrentChanged for the next
                 ' header does not validate.
@@ -574,6 +576,8 @@ Public Class RiskView
     '''</remarks>
     Private Sub chkHighRisk_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkHighRisk.CheckedChanged
         If Me.NavigatorControl.CurrentlyEditing OrElse Me.NavigatorControl.CurrentlyAdding Then
+            ' The binding never writes back, so a tick by hand is put on the header here.
+            If Me.chkHighRisk.Checked AndAlso Me.CurrentRiskHeader IsNot Nothing Then Me.CurrentRiskHeader.HighRiskIn = True
             If Me.CurrentParticipant IsNot Nothing Then
                 Me.UpdateParticipantHeader()
             End If

@@ -415,9 +415,9 @@ Partial Public Class RiskViewPresenter
         Dim currentRiskHeader As cRiskHeader = Me.View.CurrentRiskHeader
         Dim isAssignedDuringCert As Boolean = False
         If Me.View.CurrentParticipant IsNot Nothing AndAlso currentRiskHeader IsNot Nothing Then
-            ' The list is rebuilt only when it is empty. A participant with no
-            ' certification-linked headers therefore repeats the search on every call.
-            If _riskAssociatedWithCert Is Nothing OrElse _riskAssociatedWithCert.Count = 0 Then
+            ' The list is rebuilt when it is empty or the header is new, since a list built before
+            ' the header existed cannot hold it.
+            If _riskAssociatedWithCert Is Nothing OrElse _riskAssociatedWithCert.Count = 0 OrElse currentRiskHeader.isNew Then
                 GetRiskCausedCert()
             End If
             ' Headers are matched by ID, not by reference.

@@ -73,10 +73,11 @@ Partial Public Class RiskViewPresenter
                                     Mom_Max_BMI = mom.PregnancyBMIAfterpregnancy(momPregnancy)
                                     For Each anthrolist In mom.cAnthroList
                                         ' Measurements without a collected date cannot be
-                                        ' placed in the trimester and are skipped.
+                                        ' placed in the trimester, and those without a BMI
+                                        ' cannot raise it; both are skipped.
                                         If anthrolist.CollectedDt.HasValue Then
                                             If anthrolist.CollectedDt.Value.Date >= momPregnancy.LastMenstrualPeriod.Value.Date Then
-                                                If anthrolist.CollectedDt.Value.Date <= momPregnancy.LastMenstrualPeriod.Value.DateTime.AddDays(mom.GetEndDayofTrimester(1)) Then
+                                                If anthrolist.CollectedDt.Value.Date <= momPregnancy.LastMenstrualPeriod.Value.DateTime.AddDays(mom.GetEndDayofTrimester(1)) AndAlso anthrolist.BMI.HasValue Then
                                                     Dim tempanthroBmi_firsttri As Decimal = anthrolist.BMI
                                                     If Not Mom_Max_BMI.HasValue OrElse tempanthroBmi_firsttri > Mom_Max_BMI.Value Then
                                                         Mom_Max_BMI = tempanthroBmi_firsttri

@@ -79,11 +79,31 @@ Public Class JobTests
             panel.Click("btnAddRisk")
             Assert.Equal({"904"}, panel.GridCodes())
         End Using
+        ' After a record of an earlier certification, the first record of the current one led to
+        ' it; High Risk ticked by hand stays.
+        Dim earlier As New cCertification With {.ID = Guid.NewGuid(), .StartDt = DateTimeOffset.Now.AddDays(-80), .CertificationEndDt = DateTimeOffset.Now.AddDays(-31)}
+        infant.cApplicationList(0).cCertificationList.Add(earlier)
+        Record(infant, 60, "141A").Cert_ID = earlier.ID
+        Using panel As New Panel(Family(infant))
+            panel.ClickNavigator("&Add")
+            panel.SelectAvailableRisk("904")
+            panel.Click("btnAddRisk")
+            Assert.Equal("Yes", panel.Control(Of DataGridView)("grdAssignedRisks").Rows(0).Cells("colCertification").Value)
+            panel.Control(Of CheckBox)("chkHighRisk").Checked = True
+            Assert.True(panel.Header.HighRiskIn)
+        End Using
     End Sub
 
     <Fact>
     Public Sub DetermineRiskAssignsTheRisksTheRecordsMeet()
-        Using panel As New Panel(Family(SmallInfant()))
+        ' The mother's first-trimester weight was taken without a BMI.
+        Dim infant As cParticipant = SmallInfant()
+        Dim mother As cParticipant = Person("B", 300)
+        mother.cPregnancyList.Add(New cPregnancy With {.EffectiveDt = DateTimeOffset.Now.AddDays(-340), .LastMenstrualPeriod = DateTimeOffset.Now.AddDays(-365),
+            .ActualDeliveryDt = New DateTimeOffset(infant.BirthDtDate.Value)})
+        Measure(mother, 335).WeightLBS = 150D
+        infant.MomPart_ID = mother.ID
+        Using panel As New Panel(Family(infant, mother))
             panel.ClickNavigator("&Add")
             panel.Click("btnDetermineRisk")
             Assert.Equal({"103B", "141A", "142A"}, panel.GridCodes())
@@ -167,6 +187,12 @@ Public Class JobTests
             panel.ClickNavigator("&Edit")
             Assert.Contains(panel.Messages, Function(m) m.Contains("Risk 121A and Risk 121B cannot both"))
             Assert.False(panel.Navigator.EnableNavigation)
+            ' Deleting the record that failed lets the user move on.
+            Using New Dialogs("Yes")
+                panel.ClickNavigator("&Delete")
+            End Using
+            Assert.True(panel.Navigator.EnableNavigation)
+            Assert.True(panel.Control(Of TALMEBEX.Infrastructure.Control.ParticipantNavigator)("bngPrimary").EnableNavigation)
         End Using
     End Sub
 
