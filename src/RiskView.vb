@@ -81,7 +81,7 @@ Public Class RiskView
             ' The CreateNew attribute has the presenter injected by ObjectBuilder. The View
             ' back-reference is set here, before OnLoad calls OnViewReady.
             Me._presenter = value
-            Me._presenter.View = CType(Me, IRiskView)
+            Me._presenter.View = Me
         End Set
     End Property
 
@@ -701,7 +701,7 @@ Public Class RiskView
         MyBase.OnShown(e)
         ' Set after the base OnShown call, so this is the value that stands once the form is
         ' shown.
-        Me.NavigatorControl.NavigatorAddIsEnabled = CBool(Me._presenter.AddEnabledForParticipantHeader())
+        Me.NavigatorControl.NavigatorAddIsEnabled = Me._presenter.AddEnabledForParticipantHeader()
     End Sub
 
     '''<summary>
