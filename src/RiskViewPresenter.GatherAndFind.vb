@@ -35,7 +35,7 @@ Partial Public Class RiskViewPresenter
 
     Private Sub GetEffectiveWaitListCriteria()
         Dim WaitListService As IWaitListService = WorkItem.Services.Get(Of IWaitListService)()
-        Dim WaitListCriteriaList As New ClientList(Of cWaitListCriteria)()
+        Dim WaitListCriteriaList As ClientList(Of cWaitListCriteria)
         Dim CheckedWaitListCriteria As cWaitListCriteria = Nothing
         Dim CurrentStartDate As Date? = Nothing
 
@@ -67,7 +67,7 @@ Partial Public Class RiskViewPresenter
         ' on or after the first statewide entry's date. If both lists yield nothing,
         ' _waitListCriteria is set to Nothing.
         If CheckedWaitListCriteria Is Nothing Then
-            WaitListCriteriaList = WaitListService.GetWaitListByLAID(CType(Me._datamodule.BenefitFamily.LocalAgencyId, Integer))
+            WaitListCriteriaList = WaitListService.GetWaitListByLAID(Me._datamodule.BenefitFamily.LocalAgencyId)
             WaitListCriteriaList.SortList("EffectiveDt", System.ComponentModel.ListSortDirection.Descending)
             For Each wLCriteria In WaitListCriteriaList
                 If CurrentStartDate Is Nothing Then
@@ -182,13 +182,13 @@ Partial Public Class RiskViewPresenter
     ''' </summary>
     Public Function IsRiskAssigned(ByVal riskCode As String) As Boolean
         Dim riskAssigned As Boolean
-        Dim certHasRisk As cRiskDet
+        Dim matchingRiskDet As cRiskDet
         Dim parameter As New Hashtable
 
         parameter.Add("ParticipantRiskCd", riskCode)
-        certHasRisk = Me.View.CurrentRiskHeader.cRiskDetList.FindFirstInTheList(parameter)
+        matchingRiskDet = Me.View.CurrentRiskHeader.cRiskDetList.FindFirstInTheList(parameter)
 
-        If certHasRisk IsNot Nothing Then
+        If matchingRiskDet IsNot Nothing Then
             riskAssigned = True
         End If
 
@@ -264,13 +264,13 @@ Partial Public Class RiskViewPresenter
     ''' The type code is matched exactly as passed. The overload below upper-cases the participant's
     ''' current type before matching.
     ''' </summary>
-    Public Function GetPriority(ByVal riskCode As cParticipantRiskCode, ByVal participantTyepCd As String) As Short?
+    Public Function GetPriority(ByVal riskCode As cParticipantRiskCode, ByVal participantTypeCd As String) As Short?
         Dim Priority As Short? = Nothing
 
         If View.CurrentParticipant IsNot Nothing AndAlso riskCode IsNot Nothing Then
             Dim participanttyperiskcodepriority As cParticipantRiskCodePriority
             Dim parameter As Hashtable = New Hashtable()
-            parameter.Add("ParticipantTypeCd", participantTyepCd)
+            parameter.Add("ParticipantTypeCd", participantTypeCd)
             participanttyperiskcodepriority = riskCode.cParticipantRiskCodePriorityList.FindFirstInTheList(parameter)
             If participanttyperiskcodepriority IsNot Nothing Then
                 Priority = participanttyperiskcodepriority.RiskPrtyNr
@@ -392,11 +392,11 @@ Partial Public Class RiskViewPresenter
 
             For Each application As cApplication In View.CurrentParticipant.cApplicationList
                 For Each certification As cCertification In application.cCertificationList
-                    Dim tempCertId As Guid = certification.ID
+                    Dim certificationId As Guid = certification.ID
                     ' Take(1) returns an empty sequence, never Nothing, so a certification with no
                     ' linked header adds nothing.
                     riskAssociatedWithCert = (From risk As cRiskHeader In participant.cRiskHeaderList _
-                                             Where risk.Cert_ID = tempCertId _
+                                             Where risk.Cert_ID = certificationId _
                                              Order By risk.RecordedDt _
                                              Select risk).Take(1)
                     If riskAssociatedWithCert IsNot Nothing Then
@@ -487,16 +487,16 @@ Partial Public Class RiskViewPresenter
     End Sub
 
     Public Function NewRiskHeader() As cRiskHeader
-        Dim currentBenefitFamily As cParticipant = Me.View.CurrentParticipant
-        Dim currentCert As cCertification = currentBenefitFamily.CurrentCertification
-        Dim riskHeader As New cRiskHeader(currentBenefitFamily.ID, True)
+        Dim currentParticipant As cParticipant = Me.View.CurrentParticipant
+        Dim currentCert As cCertification = currentParticipant.CurrentCertification
+        Dim riskHeader As New cRiskHeader(currentParticipant.ID, True)
         Dim is11MonthOldCert As Boolean = False
 
         'Provide default cert id for children and infants
-        If currentBenefitFamily.IsInfant OrElse currentBenefitFamily.IsChild Then
-            Me.DetermineCertificationFor11MonthOld(System.DateTime.Now, True, Me.IsBreastfeedingPanelActive, currentBenefitFamily)
+        If currentParticipant.IsInfant OrElse currentParticipant.IsChild Then
+            Me.DetermineCertificationFor11MonthOld(System.DateTime.Now, True, Me.IsBreastfeedingPanelActive, currentParticipant)
 
-            If currentBenefitFamily.AgeInMonths = 11 Then
+            If currentParticipant.AgeInMonths = 11 Then
                 is11MonthOldCert = True ''This flag temporarily disables the autoassociation of 
             Else
                 is11MonthOldCert = False
@@ -505,9 +505,9 @@ Partial Public Class RiskViewPresenter
         End If
 
         ' An 11-month-old's risk is never linked to a certification automatically.
-        If (Not is11MonthOldCert) AndAlso currentBenefitFamily.IsActiveStatus AndAlso currentCert IsNot Nothing Then
+        If (Not is11MonthOldCert) AndAlso currentParticipant.IsActiveStatus AndAlso currentCert IsNot Nothing Then
 
-            Dim days As Long = DateDiff(DateInterval.Day, CType(System.DateTime.Now, Date), CType((currentCert.CertificationEndDt.Date), Date))
+            Dim days As Long = DateDiff(DateInterval.Day, System.DateTime.Now, currentCert.CertificationEndDt.Date)
             ' More than 30 days left links the risk without asking. From 1 to 30 days, the user is
             ' asked. At 0 or fewer days, Cert_ID stays unset.
             If days > 30 Then

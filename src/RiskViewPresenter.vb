@@ -93,9 +93,9 @@ Partial Public Class RiskViewPresenter
         Dim result As String = String.Empty
         If riskCode IsNot Nothing Then
             result = riskCode.ParticipantRiskCd & " - " & riskCode.Name
-            Dim highRiskCode As cParticipantRiskCodePriority = GetParticipantRiskCodePriority(riskCode)
-            If highRiskCode IsNot Nothing Then
-                If highRiskCode.HighRiskIn = True Then
+            Dim riskCodePriority As cParticipantRiskCodePriority = GetParticipantRiskCodePriority(riskCode)
+            If riskCodePriority IsNot Nothing Then
+                If riskCodePriority.HighRiskIn = True Then
                     result &= " " & "(HR)"
                 End If
             End If
@@ -245,37 +245,37 @@ Partial Public Class RiskViewPresenter
         Get
             Dim results As New Dictionary(Of String, ClientList(Of cRiskDet))
             ' Sorting a copy keeps the participant's own header list in its original order.
-            Dim testList As ClientList(Of cRiskHeader) = New ClientList(Of cRiskHeader)
-            testList.AddRange(View.CurrentParticipant.cRiskHeaderList)
-            testList.SortList("RecordedDt", System.ComponentModel.ListSortDirection.Descending)
+            Dim sortedRiskHeaders As ClientList(Of cRiskHeader) = New ClientList(Of cRiskHeader)
+            sortedRiskHeaders.AddRange(View.CurrentParticipant.cRiskHeaderList)
+            sortedRiskHeaders.SortList("RecordedDt", System.ComponentModel.ListSortDirection.Descending)
             Dim riskDetList As ClientList(Of cRiskDet) = New ClientList(Of cRiskDet)
-            If testList.Count > 0 Then
-                For Each riskHeader As cRiskHeader In testList
+            If sortedRiskHeaders.Count > 0 Then
+                For Each riskHeader As cRiskHeader In sortedRiskHeaders
                     ' Headers from the same day share one key and are merged into one group,
                     ' e.g. two headers recorded at different hours on one date give one group
                     ' holding both headers' details.
                     Dim dateValue As DateTimeOffset = riskHeader.RecordedDt
                     ' In a custom format "/" is the current culture's date separator, so the
                     ' key text follows the machine's culture.
-                    Dim riskHearderRecordDate As String = dateValue.ToString("MM/dd/yyyy")
+                    Dim riskHeaderRecordDate As String = dateValue.ToString("MM/dd/yyyy")
                     Dim riskListPerHeaderRecordDate As ClientList(Of cRiskDet) = New ClientList(Of cRiskDet)
                     For Each riskDetail As cRiskDet In riskHeader.cRiskDetList
                         ' This writes the date text onto each detail the participant holds,
                         ' not onto a copy.
-                        riskDetail.RiskHeaderRecordDt = riskHearderRecordDate
+                        riskDetail.RiskHeaderRecordDt = riskHeaderRecordDate
                         riskListPerHeaderRecordDate.Add(riskDetail)
                     Next
-                    If Not results.ContainsKey(riskHearderRecordDate) Then
-                        results.Add(riskHearderRecordDate, riskListPerHeaderRecordDate)
+                    If Not results.ContainsKey(riskHeaderRecordDate) Then
+                        results.Add(riskHeaderRecordDate, riskListPerHeaderRecordDate)
                     Else
-                        results(riskHearderRecordDate).AddRange(riskListPerHeaderRecordDate)
+                        results(riskHeaderRecordDate).AddRange(riskListPerHeaderRecordDate)
 
                     End If
                     ' The merged group is re-sorted by code after each header is added.
-                    results(riskHearderRecordDate).SortList("ParticipantRiskCd", System.ComponentModel.ListSortDirection.Ascending)
+                    results(riskHeaderRecordDate).SortList("ParticipantRiskCd", System.ComponentModel.ListSortDirection.Ascending)
                 Next
-                For Each hearderDate As String In results.Keys
-                    riskDetList.AddRange(results(hearderDate))
+                For Each headerDate As String In results.Keys
+                    riskDetList.AddRange(results(headerDate))
                 Next
             End If
 
