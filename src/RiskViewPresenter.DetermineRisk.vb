@@ -118,8 +118,8 @@ Partial Public Class RiskViewPresenter
                 If Not currentPregnancy.LastMenstrualPeriod Is Nothing Then
                     ' If no branch above set DueDate, it keeps its default Date value and the span
                     ' comes out negative. Dividing the 0 gain by it still gives 0.
-                    Dim xWeeks As Decimal = DateDiff(DateInterval.Day, currentPregnancy.LastMenstrualPeriod.Value.Date, DueDate.Date) - 1
-                    preDeliveryWks = xWeeks / 7
+                    Dim spanDays As Decimal = DateDiff(DateInterval.Day, currentPregnancy.LastMenstrualPeriod.Value.Date, DueDate.Date) - 1
+                    preDeliveryWks = spanDays / 7
 
                 End If
             End If
@@ -152,21 +152,21 @@ Partial Public Class RiskViewPresenter
             ' The selected interview must be of the matching type or DirectCast throws.
             Select Case True
                 Case participant.GetCertifiedInfant(riskHeader.RecordedDt.DateTime)
-                    Dim crit1 As New Hashtable
-                    crit1.Add("PRC_ID", participantRiskCode.ID)
-                    Return Not DirectCast(CObj(MyBase.View.SelectedInterview), cInterviewInfant).cInfantInterviewRiskList.FindFirstInTheList(crit1) Is Nothing
+                    Dim interviewRiskCrit As New Hashtable
+                    interviewRiskCrit.Add("PRC_ID", participantRiskCode.ID)
+                    Return Not DirectCast(MyBase.View.SelectedInterview, cInterviewInfant).cInfantInterviewRiskList.FindFirstInTheList(interviewRiskCrit) Is Nothing
                 Case participant.GetCertifiedChild(riskHeader.RecordedDt.DateTime)
-                    Dim crit1 As New Hashtable
-                    crit1.Add("PRC_ID", participantRiskCode.ID)
-                    Return Not DirectCast(CObj(MyBase.View.SelectedInterview), cInterviewChild).cChildInterviewRiskList.FindFirstInTheList(crit1) Is Nothing
+                    Dim interviewRiskCrit As New Hashtable
+                    interviewRiskCrit.Add("PRC_ID", participantRiskCode.ID)
+                    Return Not DirectCast(MyBase.View.SelectedInterview, cInterviewChild).cChildInterviewRiskList.FindFirstInTheList(interviewRiskCrit) Is Nothing
                 Case participant.IsPregnant
-                    Dim crit1 As New Hashtable
-                    crit1.Add("PRC_ID", participantRiskCode.ID)
-                    Return Not DirectCast(CObj(MyBase.View.SelectedInterview), cInterviewPregnant).cPregnantInterviewRiskList.FindFirstInTheList(crit1) Is Nothing
+                    Dim interviewRiskCrit As New Hashtable
+                    interviewRiskCrit.Add("PRC_ID", participantRiskCode.ID)
+                    Return Not DirectCast(MyBase.View.SelectedInterview, cInterviewPregnant).cPregnantInterviewRiskList.FindFirstInTheList(interviewRiskCrit) Is Nothing
                 Case participant.IsBreastfeeding, participant.IsNotBreastfeeding
-                    Dim crit1 As New Hashtable
-                    crit1.Add("PRC_ID", participantRiskCode.ID)
-                    Return Not DirectCast(CObj(MyBase.View.SelectedInterview), cInterviewPPBF).cPPBFInterviewRiskList.FindFirstInTheList(crit1) Is Nothing
+                    Dim interviewRiskCrit As New Hashtable
+                    interviewRiskCrit.Add("PRC_ID", participantRiskCode.ID)
+                    Return Not DirectCast(MyBase.View.SelectedInterview, cInterviewPPBF).cPPBFInterviewRiskList.FindFirstInTheList(interviewRiskCrit) Is Nothing
                 Case Else
                     Return False
             End Select

@@ -21,7 +21,7 @@ Partial Public Class RiskViewPresenter
     Function Validate() As Boolean
         Dim bIsValid As Boolean
         Dim valResults As ValidationResults
-        Dim valResultsTemp As ValidationResults
+        Dim valResultsNotAssigned As ValidationResults
         Dim part As cParticipant
         Dim currentRisk As cRiskHeader
         Dim warningList As List(Of String)
@@ -163,8 +163,8 @@ Partial Public Class RiskViewPresenter
             Dim riskHeader As cRiskHeader
             Dim riskDet As cRiskDet
             Dim bFound As Boolean = False
-            Dim cert As cApplication
-            Dim bCertNever As Boolean = False
+            Dim application As cApplication
+            Dim bEverCertified As Boolean = False
 
             ' A 501 on a participant with no certifications is reported as 10027.
             If part.NoOfCertifications = 0 Then
@@ -201,10 +201,10 @@ Partial Public Class RiskViewPresenter
                 Next
             End If
 
-            ' bCertNever is set to True when any application holds at least one certification.
-            For Each cert In part.cApplicationList
-                If cert.cCertificationList.Count > 0 Then
-                    bCertNever = True
+            ' bEverCertified is set to True when any application holds at least one certification.
+            For Each application In part.cApplicationList
+                If application.cCertificationList.Count > 0 Then
+                    bEverCertified = True
                     Exit For
                 End If
             Next
@@ -214,7 +214,7 @@ Partial Public Class RiskViewPresenter
                 riskCodeList = New List(Of String)
                 riskCodeList.Add("the participant is Pregnant")
                 valResults.AddResult(New WICValidationResult(riskCodeList, "10029", Me, "Assigned Risks", Nothing, Nothing))
-            ElseIf bCertNever = False Then
+            ElseIf bEverCertified = False Then
                 riskCodeList = New List(Of String)
                 riskCodeList.Add("the participant has never been certifed")
                 valResults.AddResult(New WICValidationResult(riskCodeList, "10029", Me, "Assigned Risks", Nothing, Nothing))
@@ -234,14 +234,14 @@ Partial Public Class RiskViewPresenter
         Me.DisplayErrorMessages(valResults)
         'As per TWS items #5612. End
 
-        valResultsTemp = New ValidationResults
+        valResultsNotAssigned = New ValidationResults
 
 
         'TFS Enhancement 7690 - Not Assigned message
         If _b401NotAssigned Then
             warningList = New List(Of String)
             warningList.Add("Risk 401")
-            valResultsTemp.AddResult(New WICValidationResult(warningList, "10047", Me, "Assigned Risks", Nothing, Nothing))
+            valResultsNotAssigned.AddResult(New WICValidationResult(warningList, "10047", Me, "Assigned Risks", Nothing, Nothing))
 
             _b401NotAssigned = False
         End If
@@ -249,11 +249,11 @@ Partial Public Class RiskViewPresenter
         If _b428NotAssigned Then
             warningList = New List(Of String)
             warningList.Add("Risk 428")
-            valResultsTemp.AddResult(New WICValidationResult(warningList, "10047", Me, "Assigned Risks", Nothing, Nothing))
+            valResultsNotAssigned.AddResult(New WICValidationResult(warningList, "10047", Me, "Assigned Risks", Nothing, Nothing))
             _b428NotAssigned = False
         End If
 
-        Me.AppendErrorMessages(Me.TransformValidationResultsToErrorList(valResultsTemp))
+        Me.AppendErrorMessages(Me.TransformValidationResultsToErrorList(valResultsNotAssigned))
 
 
         ' Only the results collected before DisplayErrorMessages decide whether the data is
@@ -266,12 +266,12 @@ Partial Public Class RiskViewPresenter
 #Region "Implemented methods/properties"
     Protected Overrides Function Save() As Boolean
         Dim bIsSaveSuccessful As Boolean
-        Dim vID As Guid = Guid.Empty
+        Dim headerID As Guid = Guid.Empty
 
         ' The header ID is captured before saving because BindData rebinds the view
         ' afterwards. This lets the same header be reselected.
         If Not Me.View.CurrentRiskHeader Is Nothing Then
-            vID = Me.View.CurrentRiskHeader.ID
+            headerID = Me.View.CurrentRiskHeader.ID
         End If
 
         bIsSaveSuccessful = SaveBenefitFamily()
@@ -279,8 +279,8 @@ Partial Public Class RiskViewPresenter
         If bIsSaveSuccessful Then
             AssignStaffPersonForHRResolved()
             ' Guid.Empty means there was no header, so the default binding is used.
-            If vID <> Guid.Empty Then
-                Me.View.BindData(vID)
+            If headerID <> Guid.Empty Then
+                Me.View.BindData(headerID)
             Else
                 Me.View.BindData()
             End If
@@ -539,34 +539,34 @@ Partial Public Class RiskViewPresenter
         anthro = Nothing
 
         If participant IsNot Nothing AndAlso latestPregnancy IsNot Nothing Then
-            For Each a As cAnthro In participant.cAnthroList
-                If a.CollectedDt IsNot Nothing Then
+            For Each measurement As cAnthro In participant.cAnthroList
+                If measurement.CollectedDt IsNot Nothing Then
                     If latestPregnancy.LastMenstrualPeriod IsNot Nothing Then
                         ' Keeps the latest measurement taken on or after the last menstrual
                         ' period. When a delivery date exists, the measurement must also fall
                         ' before it. Measurements are ignored entirely when no last menstrual
                         ' period is recorded.
-                        If a.CollectedDt.Value.Date >= latestPregnancy.LastMenstrualPeriod.Value.Date Then
+                        If measurement.CollectedDt.Value.Date >= latestPregnancy.LastMenstrualPeriod.Value.Date Then
                             If latestPregnancy.ActualDeliveryDt IsNot Nothing Then
-                                If a.CollectedDt.Value.Date < latestPregnancy.ActualDeliveryDt.Value.Date Then
+                                If measurement.CollectedDt.Value.Date < latestPregnancy.ActualDeliveryDt.Value.Date Then
                                     If anthro IsNot Nothing Then
                                         ' Only a strictly later date replaces the kept
                                         ' measurement, so with equal dates the first one in
                                         ' the list wins.
-                                        If anthro.CollectedDt.Value.Date < a.CollectedDt.Value.Date Then
-                                            anthro = a
+                                        If anthro.CollectedDt.Value.Date < measurement.CollectedDt.Value.Date Then
+                                            anthro = measurement
                                         End If
                                     Else
-                                        anthro = a
+                                        anthro = measurement
                                     End If
                                 End If
                             Else
                                 If anthro IsNot Nothing Then
-                                    If anthro.CollectedDt.Value.Date < a.CollectedDt.Value.Date Then
-                                        anthro = a
+                                    If anthro.CollectedDt.Value.Date < measurement.CollectedDt.Value.Date Then
+                                        anthro = measurement
                                     End If
                                 Else
-                                    anthro = a
+                                    anthro = measurement
                                 End If
                             End If
                         End If
@@ -587,14 +587,14 @@ Partial Public Class RiskViewPresenter
                     ' plus 25 lb gives 165.
                     If anthro.CollectedDt.Value.Date < latestPregnancy.ActualDeliveryDt.Value.Date Then
                         currentWeight = latestPregnancy.WeightGain.Value + latestPregnancy.PrepregnancyWtLB.Value
-                        Dim c As Date = latestPregnancy.ActualDeliveryDt.Value.Date
+                        Dim endDate As Date = latestPregnancy.ActualDeliveryDt.Value.Date
                     Else
                         currentWeight = anthro.WeightLBS
-                        Dim c As Date = anthro.CollectedDt.Value.DateTime
+                        Dim endDate As Date = anthro.CollectedDt.Value.DateTime
                     End If
                 Else
                     currentWeight = anthro.WeightLBS
-                    Dim c As Date = anthro.CollectedDt.Value.DateTime
+                    Dim endDate As Date = anthro.CollectedDt.Value.DateTime
                 End If
             Else
                 ' With no usable measurement, the total can still come from the pregnancy
@@ -605,7 +605,7 @@ Partial Public Class RiskViewPresenter
                         AndAlso latestPregnancy.PrepregnancyWtLB IsNot Nothing Then
 
                     currentWeight = latestPregnancy.WeightGain.Value + latestPregnancy.PrepregnancyWtLB.Value
-                    Dim c As Date = latestPregnancy.ActualDeliveryDt.Value.Date
+                    Dim endDate As Date = latestPregnancy.ActualDeliveryDt.Value.Date
                 End If
             End If
 
