@@ -33,14 +33,14 @@ Partial Public Class RiskViewPresenter
         Dim participant As cParticipant = View.CurrentParticipant
         Dim header As cRiskHeader = View.CurrentRiskHeader
         Dim latestpregnancy As cPregnancy = participant.GetLatestPregnancy(header.RecordedDt.Date)
-        Dim latestAnthro As cAnthro = participant.GetLatestAnthroUsingCollectedDate(header.RecordedDt.Date)
+        Dim latestAnthro As cAnthro
 
         'Risk 103b variable
         Dim is103b As Boolean
 
         'Risks 121b & 131 variables
         Dim is121b As Boolean
-        Dim is121a As Boolean
+        Dim is131 As Boolean
 
         If Not latestpregnancy Is Nothing Then
             If latestpregnancy.ActualDeliveryDt IsNot Nothing Then
@@ -60,16 +60,16 @@ Partial Public Class RiskViewPresenter
 
         'Initialize variables for risks
         Dim postDeliveryDate As Date? = Nothing
-        Dim afterpregnancyBMI As Decimal? = Nothing
-        Dim afterpregnancyBMINo310 As Decimal? = Nothing
+        Dim prePregnancyBMI As Decimal? = Nothing
+        Dim mostRecentPrePregnancyBMI As Decimal? = Nothing
         Dim currentBMI As Decimal? = Nothing
 
-        Dim hfaZScore As Single?
-        Dim lhfaZScore As Single?
-        Dim wfaZScore As Single?
-        Dim waistCircumferenceZScore As Single?
-        Dim adjWaistCircumferenceZScore As Single?
-        Dim bmiZScore As Single?
+        Dim heightForAgePercentile As Single?
+        Dim adjHeightForAgePercentile As Single?
+        Dim weightForHeightPercentile As Single?
+        Dim headCircumferencePercentile As Single?
+        Dim adjHeadCircumferencePercentile As Single?
+        Dim bmiForAgePercentile As Single?
         Dim isCertInfant As Boolean
         Dim isCertChild As Boolean
         Dim isPregnant As Boolean
@@ -78,12 +78,12 @@ Partial Public Class RiskViewPresenter
         Dim participantMonthsOld As Integer
         Dim isMultiFetal As Boolean
 
-        wfaZScore = FindWeightForHeight(participant, latestAnthro)
-        hfaZScore = FindHeightForAge(participant, latestAnthro)
-        lhfaZScore = FindAdjustedHeightForAge(participant, latestAnthro)
-        waistCircumferenceZScore = FindCircumferenceForAge(participant, latestAnthro)
-        adjWaistCircumferenceZScore = FindAdjustedCircumferenceForAge(participant, latestAnthro)
-        bmiZScore = FindBmiForAge(participant, latestAnthro)
+        weightForHeightPercentile = FindWeightForHeight(participant, latestAnthro)
+        heightForAgePercentile = FindHeightForAge(participant, latestAnthro)
+        adjHeightForAgePercentile = FindAdjustedHeightForAge(participant, latestAnthro)
+        headCircumferencePercentile = FindCircumferenceForAge(participant, latestAnthro)
+        adjHeadCircumferencePercentile = FindAdjustedCircumferenceForAge(participant, latestAnthro)
+        bmiForAgePercentile = FindBmiForAge(participant, latestAnthro)
         ' Certification status is checked against the full recorded DateTime, while the record
         ' lookups above use only its date part.
         isCertInfant = participant.GetCertifiedInfant(header.RecordedDt.DateTime)
@@ -96,19 +96,19 @@ Partial Public Class RiskViewPresenter
         participantMonthsOld = participant.CalculateAgeInMonths(participant.BirthDtDate.Value.Date, header.RecordedDt.Date)
 
         'For risk 502 & 503
-        Dim benefitAmount As Integer = 0
-        Dim clientList As ClientList(Of cParticipant) 'Use for risk 312 & risk 321
+        Dim certificationCount As Integer = 0
+        Dim associatedInfants As ClientList(Of cParticipant) 'Use for risk 312 & risk 321
 
-        clientList = FindAssociatedInfants()
+        associatedInfants = FindAssociatedInfants()
 
         ' This collects the birth anthros of associated infants for risk 337. Infants without
         ' one are skipped.
         Dim anthroList As New ClientList(Of cAnthro)
-        For Each participantItem As cParticipant In clientList
-            Dim anthor As cAnthro
-            anthor = participantItem.CurrentBirthAnthro
-            If Not anthor Is Nothing Then
-                anthroList.Add(anthor)
+        For Each participantItem As cParticipant In associatedInfants
+            Dim birthAnthro As cAnthro
+            birthAnthro = participantItem.CurrentBirthAnthro
+            If Not birthAnthro Is Nothing Then
+                anthroList.Add(birthAnthro)
             End If
 
         Next
@@ -123,24 +123,24 @@ Partial Public Class RiskViewPresenter
             End If
         End If
 
-        Dim foundDiffCertThanCurrentRisk As Boolean = False
+        Dim headerOnFirstCertOrNoCert As Boolean = False
         If Not participant.CurrentApplication Is Nothing Then
-            benefitAmount = participant.CurrentApplication.cCertificationList.Count
+            certificationCount = participant.CurrentApplication.cCertificationList.Count
 
 
-            ' benefitAmount is an Integer, so any non-zero certification count counts as True
+            ' certificationCount is an Integer, so any non-zero certification count counts as True
             ' here. The flag ends True when there are no certifications, or when the header's
             ' Cert_ID matches the first certification's ID. It stays False when there is no
             ' current application, when Cert_ID is null or Guid.Empty, or when Cert_ID names a
             ' later certification.
-            If benefitAmount Then
+            If certificationCount Then
                 If View.CurrentRiskHeader.Cert_ID IsNot Nothing AndAlso Not View.CurrentRiskHeader.Cert_ID.Value.Equals(Guid.Empty) Then
                     If Not participant.CurrentApplication.FirstCertification Is Nothing AndAlso View.CurrentRiskHeader.Cert_ID.Value.Equals(participant.CurrentApplication.FirstCertification.ID) Then
-                        foundDiffCertThanCurrentRisk = True
+                        headerOnFirstCertOrNoCert = True
                     End If
                 End If
             Else
-                foundDiffCertThanCurrentRisk = True
+                headerOnFirstCertOrNoCert = True
             End If
 
         End If
@@ -150,63 +150,62 @@ Partial Public Class RiskViewPresenter
             ' macro: =F856=2, =F857=2, =F858=2
             postDeliveryDate = latestpregnancy.ActualDeliveryDt.GetDateTime()
             ' macro: =F854
-            afterpregnancyBMI = participant.PregnancyBMIAfterpregnancy(latestpregnancy)
+            prePregnancyBMI = participant.PregnancyBMIAfterpregnancy(latestpregnancy)
             'macro: =F855
-            afterpregnancyBMINo310 = participant.PregnancyBMIAfterpregnancy(latestpregnancy)
-            Dim pregnancyWeightGained = latestpregnancy.WeightGain
+            mostRecentPrePregnancyBMI = participant.PregnancyBMIAfterpregnancy(latestpregnancy)
         End If
         If Not latestAnthro Is Nothing Then
             ' macro: =F842
             currentBMI = latestAnthro.BMI
         End If
 
-        ' With no anthro records at all, every BMI and z-score is cleared. Risks that depend
+        ' With no anthro records at all, every BMI and percentile is cleared. Risks that depend
         ' on them then see no data, even if a pregnancy BMI was computed above.
         If participant.cAnthroList.Count <= 0 Then 'Ticket #148967
-            afterpregnancyBMI = Nothing
-            afterpregnancyBMINo310 = Nothing
+            prePregnancyBMI = Nothing
+            mostRecentPrePregnancyBMI = Nothing
             currentBMI = Nothing
-            hfaZScore = Nothing
-            lhfaZScore = Nothing
-            wfaZScore = Nothing
-            waistCircumferenceZScore = Nothing
-            adjWaistCircumferenceZScore = Nothing
-            bmiZScore = Nothing
+            heightForAgePercentile = Nothing
+            adjHeightForAgePercentile = Nothing
+            weightForHeightPercentile = Nothing
+            headCircumferencePercentile = Nothing
+            adjHeadCircumferencePercentile = Nothing
+            bmiForAgePercentile = Nothing
         End If
 
         'Risk 101
-        If objRiskDeterminationService.IsAtRisk101(_pregnantPrePregUnderweightBMI, _breastfeedingPrePregUnderweightBMI, _nonBreastfeedingPrePregUnderweightBMI, _breastfeedingUnderweightBMI, isPregnant, isBreastFeeding, isNonBreastFeeding, afterpregnancyBMI, currentBMI, postDeliveryDate) Then
+        If objRiskDeterminationService.IsAtRisk101(_pregnantPrePregUnderweightBMI, _breastfeedingPrePregUnderweightBMI, _nonBreastfeedingPrePregUnderweightBMI, _breastfeedingUnderweightBMI, isPregnant, isBreastFeeding, isNonBreastFeeding, prePregnancyBMI, currentBMI, postDeliveryDate) Then
             AddAutoAssignedRisk("101")
         End If
 
         'Risk 103
-        If objRiskDeterminationService.IsAtRisk103B(isCertInfant, isCertChild, wfaZScore, bmiZScore, participantMonthsOld) Then
+        If objRiskDeterminationService.IsAtRisk103B(isCertInfant, isCertChild, weightForHeightPercentile, bmiForAgePercentile, participantMonthsOld) Then
             AddAutoAssignedRisk("103B")
             is103b = True
         End If
 
         ' 103A is tested only when 103B was not assigned, so the two are mutually exclusive.
-        If Not is103b AndAlso objRiskDeterminationService.IsAtRisk103A(isCertInfant, isCertChild, wfaZScore, bmiZScore, participantMonthsOld) Then
+        If Not is103b AndAlso objRiskDeterminationService.IsAtRisk103A(isCertInfant, isCertChild, weightForHeightPercentile, bmiForAgePercentile, participantMonthsOld) Then
             AddAutoAssignedRisk("103A")
         End If
 
         'Risk 111
-        If objRiskDeterminationService.IsAtRisk111(_pregnantPrePregOverWeightBMI, _breastfeedingPrePregOverWeightBMI, _nonBreastfeedingPrePregOverWeightBMI, _breastfeedingOverWeightBMI, isPregnant, isBreastFeeding, isNonBreastFeeding, afterpregnancyBMI, currentBMI, postDeliveryDate) Then
+        If objRiskDeterminationService.IsAtRisk111(_pregnantPrePregOverWeightBMI, _breastfeedingPrePregOverWeightBMI, _nonBreastfeedingPrePregOverWeightBMI, _breastfeedingOverWeightBMI, isPregnant, isBreastFeeding, isNonBreastFeeding, prePregnancyBMI, currentBMI, postDeliveryDate) Then
             AddAutoAssignedRisk("111")
         End If
 
         'Risk 113
-        If objRiskDeterminationService.IsAtRisk113(isCertChild, participantMonthsOld, wfaZScore, bmiZScore, CType(currentBMI, Single?), False) Then
+        If objRiskDeterminationService.IsAtRisk113(isCertChild, participantMonthsOld, weightForHeightPercentile, bmiForAgePercentile, CType(currentBMI, Single?), False) Then
             AddAutoAssignedRisk("113")
         End If
 
         'Risk 115
-        If objRiskDeterminationService.IsAtRisk115(isCertInfant, isCertChild, wfaZScore, participantMonthsOld) Then
+        If objRiskDeterminationService.IsAtRisk115(isCertInfant, isCertChild, weightForHeightPercentile, participantMonthsOld) Then
             AddAutoAssignedRisk("115")
         End If
 
         'Risk 114
-        AssignRisk114(objRiskDeterminationService, wfaZScore, bmiZScore, header.Cert_ID, latestAnthro)
+        AssignRisk114(objRiskDeterminationService, weightForHeightPercentile, bmiForAgePercentile, header.Cert_ID, latestAnthro)
 
         'Risk 121
         If isCertInfant OrElse isCertChild Then
@@ -215,12 +214,12 @@ Partial Public Class RiskViewPresenter
             ' Premature participants under 24 months are tested on the adjusted
             ' length/height-for-age score. All others use the unadjusted score.
             If participantMonthsOld < 24 AndAlso bornPremature Then
-                If objRiskDeterminationService.IsAtRisk121B(isCertInfant, isCertChild, lhfaZScore, participantMonthsOld, bornPremature) Then
+                If objRiskDeterminationService.IsAtRisk121B(isCertInfant, isCertChild, adjHeightForAgePercentile, participantMonthsOld, bornPremature) Then
                     is121b = True
                     AddAutoAssignedRisk("121B")
                 End If
             Else
-                If objRiskDeterminationService.IsAtRisk121B(isCertInfant, isCertChild, hfaZScore, participantMonthsOld, bornPremature) Then
+                If objRiskDeterminationService.IsAtRisk121B(isCertInfant, isCertChild, heightForAgePercentile, participantMonthsOld, bornPremature) Then
                     is121b = True
                     AddAutoAssignedRisk("121B")
                 End If
@@ -233,11 +232,11 @@ Partial Public Class RiskViewPresenter
                 ' macro: =F856
                 Dim bornPremature As Boolean = If(Not anthroForImportedRisks Is Nothing AndAlso anthroForImportedRisks.PrematureIn IsNot Nothing, CBool(anthroForImportedRisks.PrematureIn), False)
                 If participantMonthsOld < 24 AndAlso bornPremature Then
-                    If objRiskDeterminationService.IsAtRisk121A(isCertInfant, isCertChild, lhfaZScore, participantMonthsOld, bornPremature) Then
+                    If objRiskDeterminationService.IsAtRisk121A(isCertInfant, isCertChild, adjHeightForAgePercentile, participantMonthsOld, bornPremature) Then
                         AddAutoAssignedRisk("121A")
                     End If
                 Else
-                    If objRiskDeterminationService.IsAtRisk121A(isCertInfant, isCertChild, hfaZScore, participantMonthsOld, bornPremature) Then
+                    If objRiskDeterminationService.IsAtRisk121A(isCertInfant, isCertChild, heightForAgePercentile, participantMonthsOld, bornPremature) Then
                         AddAutoAssignedRisk("121A")
                     End If
                 End If
@@ -247,9 +246,9 @@ Partial Public Class RiskViewPresenter
         If latestAnthro IsNot Nothing Then
             'Risk 131
             If objRiskDeterminationService.IsAtRisk131(isPregnant, (latestAnthro.InadequateWeightGainIn IsNot Nothing AndAlso latestAnthro.InadequateWeightGainIn.Value)) Then
-                ' is121a is set only when 131 is assigned, and it suppresses the 133 check
+                ' is131 is set only when 131 is assigned, and it suppresses the 133 check
                 ' below.
-                is121a = True
+                is131 = True
                 AddAutoAssignedRisk("131")
             End If
         End If
@@ -258,13 +257,13 @@ Partial Public Class RiskViewPresenter
         AssignRisk132(objRiskDeterminationService)
 
         'Risk 133
-        If latestAnthro IsNot Nothing AndAlso Not is121a Then
+        If latestAnthro IsNot Nothing AndAlso Not is131 Then
             Dim mrpWG As Decimal? = GetPregnancyWeightGained(participant)
-            Dim mostRecentPrePregnancyWeightGained As Nullable(Of Integer)
+            Dim mostRecentPregnancyWeightGained As Nullable(Of Integer)
             If mrpWG.HasValue Then
                 ' CInt on a Decimal rounds to the nearest integer, with ties going to the even
                 ' value. For example, 12.5 becomes 12 and 13.5 becomes 14.
-                mostRecentPrePregnancyWeightGained = CInt(mrpWG.Value)
+                mostRecentPregnancyWeightGained = CInt(mrpWG.Value)
             End If
             Dim risk133Request = New Risk133Request With {.BreastfeedingPrePregnancyUnderweightBmiSysParm = Me._breastfeedingPrePregUnderweightBMI,
                                                            .BreastfeedingPrePregnancyOverweightBmiSysParm = Me._breastfeedingPrePregOverWeightBMI,
@@ -275,9 +274,9 @@ Partial Public Class RiskViewPresenter
                                                            .IsPregnant = isPregnant,
                                                            .IsBreastfeeding = isBreastFeeding,
                                                            .IsNotBreastfeeding = isNonBreastFeeding,
-                                                           .PrePregnancyBmi = afterpregnancyBMI,
-                                                           .MostRecentPregnancyPrePregnancyBmi = afterpregnancyBMINo310,
-                                                           .MostRecentPregnancyWeightGained = mostRecentPrePregnancyWeightGained,
+                                                           .PrePregnancyBmi = prePregnancyBMI,
+                                                           .MostRecentPregnancyPrePregnancyBmi = mostRecentPrePregnancyBMI,
+                                                           .MostRecentPregnancyWeightGained = mostRecentPregnancyWeightGained,
                                                            .Is133InAnthro = If(latestAnthro.ExcessiveWeightGainIn IsNot Nothing AndAlso latestAnthro.ExcessiveWeightGainIn IsNot Nothing, latestAnthro.ExcessiveWeightGainIn.Value, False),
                                                            .IsMultiFetal = isMultiFetal
                                                           }
@@ -347,11 +346,11 @@ Partial Public Class RiskViewPresenter
             ' Unlike 121, the adjusted circumference score is used for every premature
             ' participant, whatever their age.
             If bornPremature Then
-                If objRiskDeterminationService.IsAtRisk152(isCertInfant, isCertChild, adjWaistCircumferenceZScore, participantMonthsOld, bornPremature) Then
+                If objRiskDeterminationService.IsAtRisk152(isCertInfant, isCertChild, adjHeadCircumferencePercentile, participantMonthsOld, bornPremature) Then
                     AddAutoAssignedRisk("152")
                 End If
             Else
-                If objRiskDeterminationService.IsAtRisk152(isCertInfant, isCertChild, waistCircumferenceZScore, participantMonthsOld, bornPremature) Then
+                If objRiskDeterminationService.IsAtRisk152(isCertInfant, isCertChild, headCircumferencePercentile, participantMonthsOld, bornPremature) Then
                     AddAutoAssignedRisk("152")
                 End If
             End If
@@ -364,15 +363,15 @@ Partial Public Class RiskViewPresenter
 
         'Risk 201
         Dim bloodlatestLabResult As cBloodWork = participant.GetLatestBloodworkUsingCollectedDate(header.RecordedDt.Date) 'latestLabResult
-        Dim isBMNormal As Boolean?
-        Dim isBHNormal As Boolean?
+        Dim isHematocritNormal As Boolean?
+        Dim isHemoglobinNormal As Boolean?
 
-        isBMNormal = participant.IsBloodworkHemocritNormal(bloodlatestLabResult, latestpregnancy)
-        isBHNormal = participant.IsBloodworkHemoglobinNormal(bloodlatestLabResult, latestpregnancy)
+        isHematocritNormal = participant.IsBloodworkHemocritNormal(bloodlatestLabResult, latestpregnancy)
+        isHemoglobinNormal = participant.IsBloodworkHemoglobinNormal(bloodlatestLabResult, latestpregnancy)
 
         ' Only a result that is known and abnormal triggers 201; a null (unknown) result never
-        ' does. isBMNormal holds the hematocrit check and isBHNormal the hemoglobin check.
-        If (isBMNormal.HasValue AndAlso Not isBMNormal.Value) OrElse (isBHNormal.HasValue AndAlso Not isBHNormal.Value) Then
+        ' does. isHematocritNormal holds the hematocrit check and isHemoglobinNormal the hemoglobin check.
+        If (isHematocritNormal.HasValue AndAlso Not isHematocritNormal.Value) OrElse (isHemoglobinNormal.HasValue AndAlso Not isHemoglobinNormal.Value) Then
             AddAutoAssignedRisk("201")
         End If
 
@@ -398,14 +397,14 @@ Partial Public Class RiskViewPresenter
         End If
 
         'Risk 312
-        If clientList.Count > 0 Then
+        If associatedInfants.Count > 0 Then
             If Not latestpregnancy Is Nothing Then
                 'macro: =ROUND(EBDelivery,3)
 
                 Dim ebDeliveryList As List(Of Decimal) = New List(Of Decimal)
                 Dim ebDelivery As Decimal
 
-                For Each assignedItem As cParticipant In clientList
+                For Each assignedItem As cParticipant In associatedInfants
                     'macro: =ROUND(EBInfantBirth,3)
                     If latestpregnancy.ActualDeliveryDtDate.HasValue And assignedItem.BirthDtDate IsNot Nothing AndAlso latestpregnancy.ActualDeliveryDtDate.Value.Equals(assignedItem.BirthDtDate.Value) Then
                         ' Infants without a recorded birth weight never change the minimum.
@@ -497,12 +496,12 @@ Partial Public Class RiskViewPresenter
         End If
 
         'Risk 502
-        If objRiskDeterminationService.IsAtRisk502(participant.IsVOCApplicationType, benefitAmount, foundDiffCertThanCurrentRisk) Then
+        If objRiskDeterminationService.IsAtRisk502(participant.IsVOCApplicationType, certificationCount, headerOnFirstCertOrNoCert) Then
             AddAutoAssignedRisk("502")
         End If
 
         'Risk 503
-        If objRiskDeterminationService.IsAtRisk503(isPregnant, participant.IsPreCertifiedApplicationType, benefitAmount, foundDiffCertThanCurrentRisk) Then
+        If objRiskDeterminationService.IsAtRisk503(isPregnant, participant.IsPreCertifiedApplicationType, certificationCount, headerOnFirstCertOrNoCert) Then
             AddAutoAssignedRisk("503")
         End If
 
@@ -529,8 +528,7 @@ Partial Public Class RiskViewPresenter
         End If
 
         'Risk 903
-        Dim participantFosterChildDt As Date? = participant.FosterChildDt.GetDateTime
-        If objRiskDeterminationService.IsAtRisk903(participant.FosterChildIn, participantFosterChildDt, participant.FosterChildChangeDt.GetDateTime) Then
+        If objRiskDeterminationService.IsAtRisk903(participant.FosterChildIn, participant.FosterChildDt.GetDateTime, participant.FosterChildChangeDt.GetDateTime) Then
             AddAutoAssignedRisk("903")
         End If
 
