@@ -28,12 +28,12 @@ Partial Public Class RiskViewPresenter
 
         Dim participant As cParticipant = View.CurrentParticipant
         Dim riskHeader As cRiskHeader = View.CurrentRiskHeader
-        Dim BMIHt_Wt_Age As Decimal? = Nothing
+        Dim Dad_BMI As Decimal? = Nothing
         Dim Mom_current_BMI As Decimal? = Nothing
         Dim Mom_prepreg_BMI As Decimal? = Nothing
         Dim Mom_Max_BMI As Decimal? = Nothing
 
-        Dim is114_ChildIsPostpartum As Boolean = False
+        Dim is114_MomIsPostpartum As Boolean = False
         Dim ischildWithinSixMonthsAfterpregOrBF As Boolean = False
         Dim momPregnancy As cPregnancy = Nothing
         Dim MissingMotherWtHt As Boolean = False
@@ -66,19 +66,19 @@ Partial Public Class RiskViewPresenter
                                 Mom_prepreg_BMI = mom.PregnancyBMIAfterpregnancy(momPregnancy)
                                 If Not Mom_prepreg_BMI.HasValue Then
                                     MissingMotherWtHt = True
-                                    GetMomAndDadBMIFromInterview(participant, Mom_prepreg_BMI, BMIHt_Wt_Age)
+                                    GetMomAndDadBMIFromInterview(participant, Mom_prepreg_BMI, Dad_BMI)
                                 End If
                                 'REQ-1203
                                 If Not momPregnancy.LastMenstrualPeriod Is Nothing Then
                                     Mom_Max_BMI = mom.PregnancyBMIAfterpregnancy(momPregnancy)
-                                    For Each anthrolist In mom.cAnthroList
+                                    For Each momAnthro In mom.cAnthroList
                                         ' Measurements without a collected date cannot be
                                         ' placed in the trimester, and those without a BMI
                                         ' cannot raise it; both are skipped.
-                                        If anthrolist.CollectedDt.HasValue Then
-                                            If anthrolist.CollectedDt.Value.Date >= momPregnancy.LastMenstrualPeriod.Value.Date Then
-                                                If anthrolist.CollectedDt.Value.Date <= momPregnancy.LastMenstrualPeriod.Value.DateTime.AddDays(mom.GetEndDayofTrimester(1)) AndAlso anthrolist.BMI.HasValue Then
-                                                    Dim tempanthroBmi_firsttri As Decimal = anthrolist.BMI
+                                        If momAnthro.CollectedDt.HasValue Then
+                                            If momAnthro.CollectedDt.Value.Date >= momPregnancy.LastMenstrualPeriod.Value.Date Then
+                                                If momAnthro.CollectedDt.Value.Date <= momPregnancy.LastMenstrualPeriod.Value.DateTime.AddDays(mom.GetEndDayofTrimester(1)) AndAlso momAnthro.BMI.HasValue Then
+                                                    Dim tempanthroBmi_firsttri As Decimal = momAnthro.BMI
                                                     If Not Mom_Max_BMI.HasValue OrElse tempanthroBmi_firsttri > Mom_Max_BMI.Value Then
                                                         Mom_Max_BMI = tempanthroBmi_firsttri
                                                     End If
@@ -88,42 +88,42 @@ Partial Public Class RiskViewPresenter
                                         End If
                                     Next
                                 End If
-                                Dim MomInterview As InterviewEvaluation = GetInterviewAssociatedWithRisk(participant)
-                                Dim dadObjInterviewInfant As cInterviewInfant = Nothing
-                                If MomInterview IsNot Nothing Then
+                                Dim infantInterview As InterviewEvaluation = GetInterviewAssociatedWithRisk(participant)
+                                Dim interviewInfant As cInterviewInfant = Nothing
+                                If infantInterview IsNot Nothing Then
                                     ' DirectCast fails with InvalidCastException unless the
                                     ' interview is a cInterviewInfant. This also replaces any
                                     ' father BMI set from the interview fallback above.
-                                    dadObjInterviewInfant = DirectCast(MomInterview, cInterviewInfant)
-                                    BMIHt_Wt_Age = CalculateBMI(dadObjInterviewInfant.DadHeightInches, dadObjInterviewInfant.DadWeightLBS)
+                                    interviewInfant = DirectCast(infantInterview, cInterviewInfant)
+                                    Dad_BMI = CalculateBMI(interviewInfant.DadHeightInches, interviewInfant.DadWeightLBS)
                                 End If
                             Else
                                 MissingMotherWtHt = True
-                                GetMomAndDadBMIFromInterview(participant, Mom_prepreg_BMI, BMIHt_Wt_Age)
+                                GetMomAndDadBMIFromInterview(participant, Mom_prepreg_BMI, Dad_BMI)
                             End If
                         Else
                             'Get Dad Height and Weight & Calculate BMI
                             Dim childInterview As InterviewEvaluation = GetInterviewAssociatedWithRisk(participant)
-                            Dim dadObjectInterviewChild As cInterviewChild = Nothing
+                            Dim interviewChild As cInterviewChild = Nothing
                             If childInterview IsNot Nothing Then
-                                dadObjectInterviewChild = DirectCast(childInterview, cInterviewChild)
-                                BMIHt_Wt_Age = CalculateBMI(dadObjectInterviewChild.DadHeightInches, dadObjectInterviewChild.DadWeightLBS)
-                                Mom_current_BMI = CalculateBMI(dadObjectInterviewChild.MomHeightInches, dadObjectInterviewChild.MomCurrentWeightLBS)
+                                interviewChild = DirectCast(childInterview, cInterviewChild)
+                                Dad_BMI = CalculateBMI(interviewChild.DadHeightInches, interviewChild.DadWeightLBS)
+                                Mom_current_BMI = CalculateBMI(interviewChild.MomHeightInches, interviewChild.MomCurrentWeightLBS)
                             End If
                             'Get Mom pre-pregnancy BMI
-                            Dim childMom_prePregBMI As Object = mom.GetPregnancyRelatedToInfantOrChild(participant.BirthDtDate.Value.Date)
+                            Dim childMomPregnancy As Object = mom.GetPregnancyRelatedToInfantOrChild(participant.BirthDtDate.Value.Date)
                             ' Pre-pregnancy BMI is taken only for children aged 12 to 23
                             ' months whose mother has a known participant type at the recorded
                             ' date.
                             If (Not momCurParticipantType Is Nothing) AndAlso (ChildAgeInMonths >= 12 AndAlso ChildAgeInMonths < 24) Then
                                 Select Case momCurParticipantType.ParticipantTypeCD.Trim()
                                     Case "P"
-                                        If Not childMom_prePregBMI Is Nothing Then
-                                            Mom_prepreg_BMI = CType(childMom_prePregBMI.PrePregnancyBMI, Decimal?)
+                                        If Not childMomPregnancy Is Nothing Then
+                                            Mom_prepreg_BMI = CType(childMomPregnancy.PrePregnancyBMI, Decimal?)
                                         End If
                                     Case "B", "N"
-                                        If Not childMom_prePregBMI Is Nothing Then
-                                            Mom_prepreg_BMI = CType(childMom_prePregBMI.PrePregnancyBMI, Decimal?)
+                                        If Not childMomPregnancy Is Nothing Then
+                                            Mom_prepreg_BMI = CType(childMomPregnancy.PrePregnancyBMI, Decimal?)
                                         End If
                                         momPregnancy = mom.GetLatestPregnancy(riskHeader.RecordedDt.DateTime)
                                         If (Not momPregnancy Is Nothing AndAlso momPregnancy.ActualDeliveryDt.HasValue) Then
@@ -133,7 +133,7 @@ Partial Public Class RiskViewPresenter
                                             ischildWithinSixMonthsAfterpregOrBF = momPregnancy.ActualDeliveryDt.Value.Date.AddMonths(6) >= riskHeader.RecordedDt.Date
                                             If Not ischildWithinSixMonthsAfterpregOrBF Then
                                                 MissingMotherWtHt = True
-                                                GetMomAndDadBMIFromInterview(participant, Mom_prepreg_BMI, BMIHt_Wt_Age)
+                                                GetMomAndDadBMIFromInterview(participant, Mom_prepreg_BMI, Dad_BMI)
                                             End If
                                         End If
                                 End Select
@@ -148,7 +148,7 @@ Partial Public Class RiskViewPresenter
                         If Not momCurParticipantType Is Nothing Then
                             ' Trim is applied because the type code is compared exactly
                             ' against "P".
-                            is114_ChildIsPostpartum = momCurParticipantType.ParticipantTypeCD.Trim.Equals("P")
+                            is114_MomIsPostpartum = momCurParticipantType.ParticipantTypeCD.Trim.Equals("P")
                         End If
                         ' Jumps past the missing-mother branch below. A pending or active
                         ' mother whose measurements were found keeps MissingMotherWtHt False
@@ -158,10 +158,10 @@ Partial Public Class RiskViewPresenter
                 End If
                 'Mother is not active status
                 MissingMotherWtHt = True
-                GetMomAndDadBMIFromInterview(participant, Mom_prepreg_BMI, BMIHt_Wt_Age)
+                GetMomAndDadBMIFromInterview(participant, Mom_prepreg_BMI, Dad_BMI)
             Else
                 MissingMotherWtHt = True
-                GetMomAndDadBMIFromInterview(participant, Mom_prepreg_BMI, BMIHt_Wt_Age)
+                GetMomAndDadBMIFromInterview(participant, Mom_prepreg_BMI, Dad_BMI)
             End If
         Else
             'Not Infant or children
@@ -174,8 +174,8 @@ AssignRisk114:
         If riskService.IsAtRisk114(participant.GetCertifiedChild(riskHeader.RecordedDt.DateTime),
                                    participant.GetCertifiedInfant(riskHeader.RecordedDt.DateTime),
                                    participant.CalculateAgeInMonths(participant.BirthDtDate, riskHeader.RecordedDt.DateTime),
-                                   weightForHeight, bmiForAge, is114_ChildIsPostpartum, ischildWithinSixMonthsAfterpregOrBF,
-                                   BMIHt_Wt_Age, MissingMotherWtHt, Mom_prepreg_BMI, Mom_Max_BMI, certificationID, False) Then
+                                   weightForHeight, bmiForAge, is114_MomIsPostpartum, ischildWithinSixMonthsAfterpregOrBF,
+                                   Dad_BMI, MissingMotherWtHt, Mom_prepreg_BMI, Mom_Max_BMI, certificationID, False) Then
             AddAutoAssignedRisk("114")
         End If
     End Sub
@@ -238,8 +238,7 @@ AssignRisk114:
                         End If
                     End If
                 Next
-                Dim CountofAnthro As Integer = lstAnthroList.Count()
-                Select Case CountofAnthro
+                Select Case lstAnthroList.Count()
                     Case 0
                     Case 1
                         If Not RiskPregnancy.PrepregnancyWtLB Is Nothing Then
@@ -277,8 +276,8 @@ AssignRisk114:
     Private Sub AssignRisk135(ByVal riskService As IRiskDeterminationService, ByVal is135InAnthro As Boolean)
         Dim participant As cParticipant = View.CurrentParticipant
         Dim riskHeader As cRiskHeader = View.CurrentRiskHeader
-        Dim currentChildWeigthPostinfan As Boolean = False
-        Dim anthroFetched18to56DayWtCaculated As Boolean = False
+        Dim currentChildWeightPostinfant As Boolean = False
+        Dim anthroFetched18to56DayWtCalculated As Boolean = False
         ' Ages come from the participant's own properties, not from the risk header's recorded
         ' date as in AssignRisk114.
         Dim ChildAgeInMonths As Integer = participant.AgeInMonths
@@ -292,7 +291,7 @@ AssignRisk114:
         If (participant.GetCertifiedInfant(riskHeader.RecordedDt.DateTime) AndAlso Not is135InAnthro) Then
             If (participant.BirthDtDate.HasValue AndAlso participant.BirthWeightLBS IsNot Nothing) Then
                 Dim ChildBirthWt As Decimal? = participant.BirthWeightLBS
-                Dim ChildBithWeigth As Decimal? = participant.BirthWeightLBS
+                Dim ChildBirthWeight As Decimal? = participant.BirthWeightLBS
                 'Post Conditions - 135
                 If participant.AgeInDays < 14 Then
                     For Each anthro In CType(participant.cAnthroList, List(Of cAnthro))
@@ -301,17 +300,15 @@ AssignRisk114:
                             If Not anthro.BirthMeasureIn Then
                                 If anthro.CollectedDt IsNot Nothing Then
                                     If anthro.CollectedDt.Value.Date <= riskHeader.RecordedDt.Date Then
-                                        ChildBirthWt = ChildBithWeigth
-                                        Dim ChildBirthWtGrowth As Decimal = CDec(ChildBirthWt - anthro.WeightLBS)
-                                        Dim blnAnthroLowerThanBirthWt As Boolean? = anthro.WeightLBS < ChildBithWeigth
+                                        ChildBirthWt = ChildBirthWeight
+                                        Dim ChildBirthWtLoss As Decimal = CDec(ChildBirthWt - anthro.WeightLBS)
+                                        Dim blnAnthroLowerThanBirthWt As Boolean? = anthro.WeightLBS < ChildBirthWeight
 
                                         If blnAnthroLowerThanBirthWt Is Nothing OrElse blnAnthroLowerThanBirthWt.Value Then
-                                            Dim cWeight As Decimal = ChildBirthWtGrowth
-                                            Dim Damt As Decimal = CDec(0.07)
-                                            Dim blnChildBirthWtGrowth As Boolean? = cWeight >= (Damt * ChildBithWeigth)
-                                            If blnChildBirthWtGrowth Then
+                                            Dim blnChildBirthWtLoss As Boolean? = ChildBirthWtLoss >= (CDec(0.07) * ChildBirthWeight)
+                                            If blnChildBirthWtLoss Then
                                                 If blnAnthroLowerThanBirthWt IsNot Nothing Then
-                                                    currentChildWeigthPostinfan = True
+                                                    currentChildWeightPostinfant = True
                                                     Exit For
                                                 End If
                                             End If
@@ -322,9 +319,9 @@ AssignRisk114:
                         End If
                     Next
                 ElseIf (participant.AgeInDays >= 14 AndAlso ChildAgeInMonths <= 6) Then
-                    For Each anthrolist In CType(participant.cAnthroList, List(Of cAnthro))
-                        If Not anthrolist.CollectedDt Is Nothing Then
-                            lstAnthroList.Add(anthrolist)
+                    For Each anthro In CType(participant.cAnthroList, List(Of cAnthro))
+                        If Not anthro.CollectedDt Is Nothing Then
+                            lstAnthroList.Add(anthro)
                         End If
                     Next
                     lstAnthroList.SortList("CollectedDt", ListSortDirection.Ascending)
@@ -339,7 +336,7 @@ AssignRisk114:
                             ' weighed one is lighter than that earlier weight.
                             If DateDifference >= 56 AndAlso anthro.WeightLBS IsNot Nothing Then
                                 If anthro4to8WksWtLBS > anthro.WeightLBS Then
-                                    anthroFetched18to56DayWtCaculated = True
+                                    anthroFetched18to56DayWtCalculated = True
                                     Exit For
                                 End If
                             End If
@@ -358,7 +355,7 @@ AssignRisk114:
         If riskService.IsAtRisk135(participant.GetCertifiedInfant(riskHeader.RecordedDt.DateTime),
                                    participant.GetCertifiedChild(riskHeader.RecordedDt.DateTime),
                                    ChildAgeInMonths, ChildAgeInDays, is135InAnthro,
-                                   currentChildWeigthPostinfan, anthroFetched18to56DayWtCaculated) Then
+                                   currentChildWeightPostinfant, anthroFetched18to56DayWtCalculated) Then
             AddAutoAssignedRisk("135")
         End If
     End Sub
@@ -466,11 +463,9 @@ AssignRisk114:
             Dim participant As cParticipant = View.CurrentParticipant
             Dim riskCheckDate As DateTime = DateTime.MinValue
             Dim Pregnancy20WeekNr As Integer
-            Dim isPregnant As New Boolean
-            isPregnant = True
             ' Selects the first case equal to True, so pregnancy is checked before the two
             ' postpartum states. If neither matches, Pregnancy20WeekNr stays 0.
-            Select Case (isPregnant)
+            Select Case True
                 Case participant.IsPregnant
                     Dim objInterview As cInterviewPregnant = DirectCast(View.SelectedInterview, cInterviewPregnant)
                     If objInterview.Pregnancy20WeekNr.HasValue Then
