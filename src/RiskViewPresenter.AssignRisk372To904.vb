@@ -110,17 +110,17 @@ Partial Public Class RiskViewPresenter
         ' In different words, if the function is called the above 2 parameters are always passed as TRUE and ">=0 and <=12", 
         ' respectively.
 
-        Dim isInterviewBoolean As Boolean = False
+        Dim isMomOnWIC As Boolean = False
         ' The TypeOf check makes a non-infant interview count as False instead of failing the
         ' cast. A missing MomOnWICIn answer also counts as False.
         If TypeOf (MyBase.View.SelectedInterview) Is cInterviewInfant Then
             Dim isInterviewMomOnWICIn As Boolean? = CType(MyBase.View.SelectedInterview, cInterviewInfant).MomOnWICIn
             If isInterviewMomOnWICIn.HasValue Then
-                isInterviewBoolean = isInterviewMomOnWICIn.Value
+                isMomOnWIC = isInterviewMomOnWICIn.Value
             End If
         End If
 
-        If (riskService.IsAtRisk701(currentParticipant.GetCertifiedInfant(currentRiskHeader.RecordedDt.DateTime), currentParticipant.AgeInMonths, isInterviewBoolean, InterviewRiskExists("701"), isCurrApplTypeCd)) Then
+        If (riskService.IsAtRisk701(currentParticipant.GetCertifiedInfant(currentRiskHeader.RecordedDt.DateTime), currentParticipant.AgeInMonths, isMomOnWIC, InterviewRiskExists("701"), isCurrApplTypeCd)) Then
             AddAutoAssignedRisk("701")
         End If
 
@@ -137,10 +137,10 @@ Partial Public Class RiskViewPresenter
 
         Dim returnCd As cRiskDet = Nothing
 
-        Dim riskCodeList As cParticipantRiskCode = FindParticipantRiskCode(riskCd)
+        Dim riskCode As cParticipantRiskCode = FindParticipantRiskCode(riskCd)
 
-        If riskCodeList IsNot Nothing Then
-            returnCd = AddRiskDetail(isNew, riskCodeList, riskHeaderId, manuallyEntered)
+        If riskCode IsNot Nothing Then
+            returnCd = AddRiskDetail(isNew, riskCode, riskHeaderId, manuallyEntered)
         End If
 
         Return returnCd
@@ -280,8 +280,8 @@ Partial Public Class RiskViewPresenter
                                 ' The letter comes from the priority: 1 gives "601A" and 3 gives
                                 ' "601C". The priority must be between 1 and 26, or Substring
                                 ' throws ArgumentOutOfRangeException.
-                                Dim childRiskCd As String = "601" & alphaIndexString.Substring(isChildPriority.Value - 1, 1)
-                                Dim isRiskCodeOb As cParticipantRiskCode = FindParticipantRiskCode(childRiskCd)
+                                Dim momRiskCd As String = "601" & alphaIndexString.Substring(isChildPriority.Value - 1, 1)
+                                Dim isRiskCodeOb As cParticipantRiskCode = FindParticipantRiskCode(momRiskCd)
 
                                 Dim isRiskCodePriority As cParticipantRiskCodePriority = GetParticipantRiskCodePriority(isRiskCodeOb, parentPart)
 
@@ -292,17 +292,17 @@ Partial Public Class RiskViewPresenter
                                 If (isRiskCodeOb IsNot Nothing) AndAlso isRiskCodeOb.Status.Trim.Equals("A") AndAlso (isRiskCodePriority IsNot Nothing) _
                                      AndAlso isRiskCodePriority.Status.Trim.Equals("A") AndAlso (Not IsRiskAssigned(isRiskCodeOb.ParticipantRiskCd)) Then
 
-                                    Dim isRiskDet As String = isRiskCodeOb.ParticipantRiskCd & " - " & isRiskCodeOb.Name
+                                    Dim riskNm As String = isRiskCodeOb.ParticipantRiskCd & " - " & isRiskCodeOb.Name
 
                                     If isRiskCodePriority.HighRiskIn Then
-                                        isRiskDet &= " (HR)"
+                                        riskNm &= " (HR)"
                                     End If
 
                                     ' The entry is added straight to the mother's risk header
                                     ' rather than through AddAutoAssignedRisk, because the target
                                     ' is the mother and not the current participant.
-                                    parentPart.CurrentRiskHeader.cRiskDetList.Add(New cRiskDet(True, childRiskCd, isChildPriority,
-                                                                                               parentPart.CurrentRiskHeader.ID, isRiskDet, False))
+                                    parentPart.CurrentRiskHeader.cRiskDetList.Add(New cRiskDet(True, momRiskCd, isChildPriority,
+                                                                                               parentPart.CurrentRiskHeader.ID, riskNm, False))
                                 End If
                             End If
                         End If
@@ -327,26 +327,26 @@ Partial Public Class RiskViewPresenter
             Dim isChildLowestRiskPriority As Nullable(Of Short) = Nothing
 
             ' Find the first child that is certified and share the same risk header ID - the latest pregnancy date
-            For Each riskDet As cParticipant In _datamodule.BenefitFamily.CurrentParticipants
-                If riskDet.MomPart_ID.HasValue Then
+            For Each childPart As cParticipant In _datamodule.BenefitFamily.CurrentParticipants
+                If childPart.MomPart_ID.HasValue Then
 
-                    If riskDet.MomPart_ID.Value = currentParticipant.ID Then
+                    If childPart.MomPart_ID.Value = currentParticipant.ID Then
                         ' is this a child and is the mother's risk header ID same date child ?
-                        If ((riskDet.CurrentRiskHeader IsNot Nothing) AndAlso (currentParticipant.CurrentRiskHeader IsNot Nothing)) AndAlso (riskDet.CurrentRiskHeader.RecordedDt.Date = currentParticipant.CurrentRiskHeader.RecordedDt.Date) Then
-                            If riskDet.GetCertifiedInfant(currentParticipant.CurrentRiskHeader.RecordedDt.DateTime) Then
+                        If ((childPart.CurrentRiskHeader IsNot Nothing) AndAlso (currentParticipant.CurrentRiskHeader IsNot Nothing)) AndAlso (childPart.CurrentRiskHeader.RecordedDt.Date = currentParticipant.CurrentRiskHeader.RecordedDt.Date) Then
+                            If childPart.GetCertifiedInfant(currentParticipant.CurrentRiskHeader.RecordedDt.DateTime) Then
                                 ' The first certified infant seeds the date. Any later infant with
                                 ' the same or a later birth date replaces it, so the loop ends
                                 ' holding the latest birth date among the mother's certified
                                 ' infants.
                                 If (Not isPartListPregnancyDt.HasValue) Then
                                     ' just pick the first firdst
-                                    isPartListPregnancyDt = riskDet.BirthDtDate.Value
+                                    isPartListPregnancyDt = childPart.BirthDtDate.Value
                                 End If
-                                If riskDet.BirthDtDate.HasValue AndAlso (riskDet.BirthDtDate.Value.Date >= isPartListPregnancyDt.Value.Date) Then
-                                    isPartListPregnancyDt = riskDet.BirthDtDate.Value
+                                If childPart.BirthDtDate.HasValue AndAlso (childPart.BirthDtDate.Value.Date >= isPartListPregnancyDt.Value.Date) Then
+                                    isPartListPregnancyDt = childPart.BirthDtDate.Value
                                 End If
 
-                                isPartList.Add(riskDet)
+                                isPartList.Add(childPart)
 
                             End If
                         End If
@@ -407,10 +407,10 @@ Partial Public Class RiskViewPresenter
                         ' same letter. For example, priority 2 gives 601B and 702B.
                         Dim momRiskCd As String = "601" & alphaIndexString.Substring(isiLowestRiskPrty.Value - 1, 1)
                         Dim isRiskCodePrtOb As cParticipantRiskCode = FindParticipantRiskCode(momRiskCd)
-                        Dim isiChildPrty As Nullable(Of Short) =
+                        Dim isiMomPrty As Nullable(Of Short) =
                                 GetPriority(isRiskCodePrtOb)
 
-                        If (isRiskCodePrtOb IsNot Nothing) AndAlso isiChildPrty.HasValue Then
+                        If (isRiskCodePrtOb IsNot Nothing) AndAlso isiMomPrty.HasValue Then
 
                             ' The infants are updated even when the mother's 601 code was already
                             ' assigned earlier.
@@ -443,14 +443,14 @@ Partial Public Class RiskViewPresenter
                                 If (isRiskCodeOb IsNot Nothing) AndAlso isRiskCodeOb.Status.Trim.Equals("A") AndAlso (isRiskCodePriority IsNot Nothing) _
                                          AndAlso isRiskCodePriority.Status.Trim.Equals("A") AndAlso (Not IsRiskAssigned(isRiskCodeOb.ParticipantRiskCd)) Then
 
-                                    Dim isRiskDet As String = isRiskCodeOb.ParticipantRiskCd & " - " & isRiskCodeOb.Name
+                                    Dim riskNm As String = isRiskCodeOb.ParticipantRiskCd & " - " & isRiskCodeOb.Name
 
                                     If isRiskCodePriority.HighRiskIn Then
-                                        isRiskDet &= " (HR)"
+                                        riskNm &= " (HR)"
                                     End If
 
                                     isPart.CurrentRiskHeader.cRiskDetList.Add(New cRiskDet(True, childRiskCd, isiLowestRiskPrty,
-                                                                                           isPart.CurrentRiskHeader.ID, isRiskDet, False))
+                                                                                           isPart.CurrentRiskHeader.ID, riskNm, False))
                                 End If
                             Next
 
@@ -475,24 +475,24 @@ Partial Public Class RiskViewPresenter
             Dim isiPmtLowestPrty As Nullable(Of Short) = Nothing
 
             ' Find the first child that is certified and share the same risk header ID - the latest pregnancy date
-            For Each riskDet As cParticipant In _datamodule.BenefitFamily.CurrentParticipants
-                If riskDet.MomPart_ID.HasValue AndAlso (riskDet.MomPart_ID.Value = currentParticipant.ID) Then
+            For Each childPart As cParticipant In _datamodule.BenefitFamily.CurrentParticipants
+                If childPart.MomPart_ID.HasValue AndAlso (childPart.MomPart_ID.Value = currentParticipant.ID) Then
                     ' is this a child and is the mother's risk header ID same date child ?
-                    If ((riskDet.CurrentRiskHeader IsNot Nothing) AndAlso (currentParticipant.CurrentRiskHeader IsNot Nothing)) _
-                        AndAlso riskDet.GetCertifiedInfant(currentParticipant.CurrentRiskHeader.RecordedDt.DateTime) _
-                        AndAlso (Not riskDet.IsFosterChild) Then
+                    If ((childPart.CurrentRiskHeader IsNot Nothing) AndAlso (currentParticipant.CurrentRiskHeader IsNot Nothing)) _
+                        AndAlso childPart.GetCertifiedInfant(currentParticipant.CurrentRiskHeader.RecordedDt.DateTime) _
+                        AndAlso (Not childPart.IsFosterChild) Then
 
-                        isiPmtList.Add(riskDet)
+                        isiPmtList.Add(childPart)
 
                         If (Not isiPmtLowestPrty.HasValue) Then
-                            isiPmtLowestPrty = riskDet.HighestRiskPriority
+                            isiPmtLowestPrty = childPart.HighestRiskPriority
                         End If
 
                         ' The tie and seeding rules are the same as in the breastfeeding branch,
                         ' and the infant with the lowest priority number sets the letter.
-                        If riskDet.HighestRiskPriority.HasValue AndAlso (riskDet.HighestRiskPriority.Value <= isiPmtLowestPrty.Value) Then
-                            isiLowestPmt = riskDet
-                            isiPmtLowestPrty = riskDet.HighestRiskPriority.Value
+                        If childPart.HighestRiskPriority.HasValue AndAlso (childPart.HighestRiskPriority.Value <= isiPmtLowestPrty.Value) Then
+                            isiLowestPmt = childPart
+                            isiPmtLowestPrty = childPart.HighestRiskPriority.Value
                         End If
                     End If
                 End If
