@@ -63,14 +63,14 @@ Partial Public Class RiskViewPresenter
                             ' Taking .Value requires the infant to have a birth date.
                             momPregnancy = mom.GetPregnancyRelatedToInfantOrChild(participant.BirthDtDate.Value.Date)
                             If Not momPregnancy Is Nothing Then
-                                Mom_prepreg_BMI = mom.PregnancyBMIAfterpregnancy(momPregnancy)
+                                Mom_prepreg_BMI = mom.GetPrePregnancyBMI(momPregnancy)
                                 If Not Mom_prepreg_BMI.HasValue Then
                                     MissingMotherWtHt = True
                                     GetMomAndDadBMIFromInterview(participant, Mom_prepreg_BMI, Dad_BMI)
                                 End If
                                 'REQ-1203
                                 If Not momPregnancy.LastMenstrualPeriod Is Nothing Then
-                                    Mom_Max_BMI = mom.PregnancyBMIAfterpregnancy(momPregnancy)
+                                    Mom_Max_BMI = mom.GetPrePregnancyBMI(momPregnancy)
                                     For Each momAnthro In mom.cAnthroList
                                         ' Measurements without a collected date cannot be
                                         ' placed in the trimester, and those without a BMI

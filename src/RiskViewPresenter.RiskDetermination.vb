@@ -150,9 +150,9 @@ Partial Public Class RiskViewPresenter
             ' macro: =F856=2, =F857=2, =F858=2
             postDeliveryDate = latestpregnancy.ActualDeliveryDt.GetDateTime()
             ' macro: =F854
-            prePregnancyBMI = participant.PregnancyBMIAfterpregnancy(latestpregnancy)
+            prePregnancyBMI = participant.GetPrePregnancyBMI(latestpregnancy)
             'macro: =F855
-            mostRecentPrePregnancyBMI = participant.PregnancyBMIAfterpregnancy(latestpregnancy)
+            mostRecentPrePregnancyBMI = participant.GetPrePregnancyBMI(latestpregnancy)
         End If
         If Not latestAnthro Is Nothing Then
             ' macro: =F842
@@ -366,7 +366,7 @@ Partial Public Class RiskViewPresenter
         Dim isHematocritNormal As Boolean?
         Dim isHemoglobinNormal As Boolean?
 
-        isHematocritNormal = participant.IsBloodworkHemocritNormal(bloodlatestLabResult, latestpregnancy)
+        isHematocritNormal = participant.IsBloodworkHematocritNormal(bloodlatestLabResult, latestpregnancy)
         isHemoglobinNormal = participant.IsBloodworkHemoglobinNormal(bloodlatestLabResult, latestpregnancy)
 
         ' Only a result that is known and abnormal triggers 201; a null (unknown) result never

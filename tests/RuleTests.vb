@@ -223,9 +223,9 @@ Public Class RuleTests
         Dim blood = Function(hemoglobin As Decimal?) New cBloodWork With {.CollectedDt = DateTimeOffset.Now, .HemoglobinValue = hemoglobin, .HematocritValue = 32.5D}
         Assert.False(child.IsBloodworkHemoglobinNormal(blood(11.05D), Nothing))
         Assert.True(child.IsBloodworkHemoglobinNormal(blood(11.1D), Nothing))
-        Assert.False(child.IsBloodworkHemocritNormal(blood(11.1D), Nothing))
+        Assert.False(child.IsBloodworkHematocritNormal(blood(11.1D), Nothing))
         Assert.True(woman.IsBloodworkHemoglobinNormal(blood(10.5D), pregnancy))
-        Assert.True(woman.IsBloodworkHemocritNormal(blood(10.5D), pregnancy))
+        Assert.True(woman.IsBloodworkHematocritNormal(blood(10.5D), pregnancy))
         Assert.False(woman.IsBloodworkHemoglobinNormal(blood(10.5D), Nothing))
         Assert.Null(woman.IsBloodworkHemoglobinNormal(blood(Nothing), pregnancy))
         Assert.Null(Person("I", 3).IsBloodworkHemoglobinNormal(blood(9D), Nothing))
