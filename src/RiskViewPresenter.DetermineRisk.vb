@@ -26,7 +26,7 @@ Partial Public Class RiskViewPresenter
     ''' period to the end date. Example: 30 lb gained over 281 days gives (281 - 1) / 7 = 40 weeks,
     ''' 40 / 4 = 10 months, so 3 lb per month.
     ''' </summary>
-    Private Function GetPregnancyMaximumWeightGainedPerMonth(ByVal participant As cParticipant) As Decimal?
+    Private Function GetPregnancyWeightGainedPerMonth(ByVal participant As cParticipant) As Decimal?
         Dim retVal As Decimal? = Nothing
         Dim currentPregnancy As cPregnancy = participant.LatestPregnancyRecord
         Dim DueDate As Date
