@@ -5,7 +5,7 @@ Imports TALMEBEX.RiskDeterminationController.Interface.Services
 Namespace RiskDeterminationController
 
     ''' <summary>
-    ''' The nutrition-risk rules (see RISK-CRITERIA.md). Unknown values (Nothing) never raise a risk;
+    ''' The nutrition-risk rules. Unknown values (Nothing) never raise a risk;
     ''' a BMI threshold of 0 or less is "not configured" and makes its branch False.
     ''' </summary>
     Public Class RiskDeterminationService

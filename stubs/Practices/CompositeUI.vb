@@ -57,12 +57,11 @@ Namespace Microsoft.Practices.CompositeUI
         ''' <summary>Runs every subscriber of the topic before returning.</summary>
         Private Sub Fire(topic As String, sender As Object, e As EventArgs)
             For Each subscription As Subscription In _subscriptions.Where(Function(s) s.Topic = topic).ToList()
-                Dim target As Subscription = subscription
-                Dim handler As SendOrPostCallback = Sub(state) target.Method.Invoke(target.Target, New Object() {sender, e})
-                If target.Context Is Nothing OrElse target.Context Is SynchronizationContext.Current Then
+                Dim handler As SendOrPostCallback = Sub(state) subscription.Method.Invoke(subscription.Target, New Object() {sender, e})
+                If subscription.Context Is Nothing OrElse subscription.Context Is SynchronizationContext.Current Then
                     handler(Nothing)
                 Else
-                    target.Context.Send(handler, Nothing)
+                    subscription.Context.Send(handler, Nothing)
                 End If
             Next
         End Sub
